@@ -1,0 +1,65 @@
+''' <summary>
+''' DXF の読込み（Form1 の「開く」）と保存（「保存」）のテスト。
+''' </summary>
+<TestFixture>
+Public Class DxfTests
+
+    Private work As String
+
+    <SetUp>
+    Public Sub SetUp()
+        work = Path.Combine(Path.GetTempPath(), "dxftest-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(work)
+    End Sub
+
+    <TearDown>
+    Public Sub TearDown()
+        Directory.Delete(work, True)
+    End Sub
+
+    ''' <summary>ENTITIES セクションだけの DXF を書き、そのパスを返す。</summary>
+    Private Function WriteDxf(ByVal name As String, ByVal ParamArray entities As String()) As String
+        Dim fname As String = Path.Combine(work, name)
+        Dim lines As New List(Of String)(New String() {"  0", "SECTION", "  2", "ENTITIES"})
+        For Each ent As String In entities
+            lines.Add("  0")
+            lines.AddRange(ent.Split("|"c))
+        Next
+        lines.AddRange(New String() {"  0", "ENDSEC", "  0", "EOF"})
+        File.WriteAllLines(fname, lines.ToArray())
+        Return fname
+    End Function
+
+    Friend Const SAMPLE_LINE1 As String = "LINE|  8|0| 62|1| 10|0.0| 20|0.0| 11|10.0| 21|0.0"
+    Friend Const SAMPLE_LINE2 As String = "LINE|  8|0| 62|1| 10|0.0| 20|5.0| 11|10.0| 21|5.0"
+    Friend Const SAMPLE_ARC As String = "ARC|  8|0| 62|2| 10|0.0| 20|0.0| 40|5.0| 50|0.0| 51|90.0"
+    Friend Const SAMPLE_CIRCLE As String = "CIRCLE|  8|0| 62|3| 10|20.0| 20|20.0| 40|2.0"
+    Friend Const SAMPLE_POINT As String = "POINT|  8|0| 62|4| 10|5.0| 20|5.0"
+
+    Private Shared ReadOnly sampleSummary As String = _
+        "0-4" & vbTab & "1" & vbCrLf & _
+        "10-1" & vbTab & "2" & vbCrLf & _
+        "5-2" & vbTab & "1" & vbCrLf & _
+        "4-3" & vbTab & "1" & vbCrLf & _
+        "46.70354" & vbCrLf
+
+    <Test>
+    Public Sub Open_SummarisesEveryKindAndTotalLength()
+        Dim fname As String = WriteDxf("sample.dxf", SAMPLE_LINE1, SAMPLE_LINE2, SAMPLE_ARC, SAMPLE_CIRCLE, SAMPLE_POINT)
+
+        Dim result As readData = New clsMainRead().readDxf_new(fname)
+
+        Assert.AreEqual(sampleSummary, result.co)
+        Assert.AreEqual(20 + 5 * Math.PI / 2 + 4 * Math.PI + 2 * Math.PI, result.ll, 0.001)
+    End Sub
+
+    <Test>
+    Public Sub Open_NoEntitiesGivesNoelmLines()
+        Dim fname As String = WriteDxf("empty.dxf")
+
+        Dim result As readData = New clsMainRead().readDxf_new(fname)
+
+        Assert.AreEqual("noelmP" & vbCrLf & "noelmL" & vbCrLf & "noelmA" & vbCrLf & "noelmC" & vbCrLf & "noelmLen" & vbCrLf, result.co)
+    End Sub
+
+End Class

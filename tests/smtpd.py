@@ -1,0 +1,17 @@
+# Test SMTP server: aiosmtpd with AUTH for one user, delivering into a Maildir.
+# Usage: smtpd.py PORT MAILDIR USER PASSWORD
+import sys, time
+from aiosmtpd.controller import Controller
+from aiosmtpd.handlers import Mailbox
+from aiosmtpd.smtp import AuthResult
+
+port, maildir, user, password = int(sys.argv[1]), sys.argv[2], sys.argv[3], sys.argv[4]
+
+def check(server, session, envelope, mechanism, data):
+    return AuthResult(success=(data.login.decode() == user and data.password.decode() == password))
+
+controller = Controller(Mailbox(maildir), hostname="127.0.0.1", port=port,
+                        authenticator=check, auth_require_tls=False)
+controller.start()
+while True:
+    time.sleep(3600)
