@@ -522,7 +522,7 @@ Partial Module mainRead
                     ' arc.
                     chkGroup = dxfElem(ix).fi - Int(dxfElem(ix).fi / 10) * 10
                     If chkGroup = 0 Then                                                                 '点
-                        writePoint(dxfElem(ix).la, dxfElem(ix).va, dxfElem(ix).co, dxfElem(ix).sx, dxfElem(ix).sy, myfileName)
+                        writePoint(dxfElem(ix).la, dxfElem(ix).va, dxfElem(ix).co, dxfElem(ix).cx, dxfElem(ix).cy, myfileName)
                     ElseIf chkGroup = 1 Then                                                             '直線
                         writeLine(dxfElem(ix).la, dxfElem(ix).va, dxfElem(ix).co, dxfElem(ix).sx, dxfElem(ix).sy, dxfElem(ix).ex, dxfElem(ix).ey, myfileName)
                     ElseIf chkGroup = 2 Then                                                             '円弧

@@ -62,4 +62,31 @@ Public Class DxfTests
         Assert.AreEqual("noelmP" & vbCrLf & "noelmL" & vbCrLf & "noelmA" & vbCrLf & "noelmC" & vbCrLf & "noelmLen" & vbCrLf, result.co)
     End Sub
 
+    ''' <summary>読み込んだ要素の種類と座標の一覧。</summary>
+    Private Shared Function Elements() As String()
+        Dim list As New List(Of String)
+        For i As Integer = 0 To ec - 1
+            With dxfElem(i)
+                list.Add(String.Format("{0} s({1:0.###},{2:0.###}) e({3:0.###},{4:0.###}) c({5:0.###},{6:0.###}) r{7:0.###} a{8:0.###}..{9:0.###}", _
+                                       .fi, .sx, .sy, .ex, .ey, .cx, .cy, .ra, .sa, .ea))
+            End With
+        Next
+        Return list.ToArray()
+    End Function
+
+    <Test>
+    Public Sub Save_WritesTheSameEntitiesAtTheSamePlaces()
+        Dim fname As String = WriteDxf("sample.dxf", SAMPLE_LINE1, SAMPLE_LINE2, SAMPLE_ARC, SAMPLE_CIRCLE, SAMPLE_POINT)
+        Dim first As readData = New clsMainRead().readDxf_new(fname)
+        Dim before As String() = Elements()
+        Dim saved As String = Path.Combine(work, "saved.dxf")
+
+        Call New clsFileOperate().writedxf(saved)
+        Dim again As readData = New clsMainRead().readDxf_new(saved)
+
+        CollectionAssert.AreEqual(before, Elements())
+        Assert.AreEqual(first.co, again.co)
+        Assert.AreEqual("0 s(4,4) e(6,6) c(5,5) r1 a0..0", before(4))
+    End Sub
+
 End Class
