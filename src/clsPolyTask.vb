@@ -60,6 +60,7 @@ Partial Module mainRead
                     dxfElem(ec).my = pnt2.Y
 
                     dxfElem(ec).ci = (dxfElem(ec).ra * pi * 2 * (dxfElem(ec).ea - dxfElem(ec).sa) / (2 * pi))      '円弧長'20/10/20
+                    dxfElem(ec).le = clCmn.LenghtARC(dxfElem(ec).sa, dxfElem(ec).ea, dxfElem(ec).ra)
                 End If
 
                 Select Case dxfElem(ec).fi

@@ -265,7 +265,7 @@ Partial Module mainRead
 
             threePnt.ci = threePnt.ra * 2 * pi * (threePnt.ea - threePnt.sa) / 360
 
-            cacPoint = (threePnt.sa + (threePnt.ea - threePnt.sa) / 2) * pi / 180
+            cacPoint = threePnt.sa + (threePnt.ea - threePnt.sa) / 2
             If cacPoint < 0 Then cacPoint = (2 * pi) - cacPoint
             If cacPoint > 2 * pi Then cacPoint = cacPoint - 2 * pi
             ' Each branch places the point at distance ra from the centre in direction cacPoint.

@@ -158,11 +158,13 @@ Partial Module mainRead
                             End If
                             If readInfo2.ef = True Then
                                 changeElement1()
+                                outCnt = cnt
                                 writePolyline()
                                 Erase polyElement : ReDim polyElement(3000)
                                 Erase outElement : ReDim outElement(3000)
                                 vercnt = 0
                                 cnt = 0
+                                outCnt = 0
                                 polyInfo.cl = False
                                 Return col
                             End If
@@ -201,9 +203,8 @@ Partial Module mainRead
                     cathLine = dxfLines(cathCol)
                     polyElement(vercnt).X = Val(cathLine)
                     ' bfCheck reaches 2 only when X and then Y both equal the previous vertex.
-                    ' startX and startY are static, so the comparison carries across calls and
-                    ' polylines.
-                    If startX = polyElement(vercnt).X Then bfCheck = 1
+                    ' The first vertex of a polyline has no previous one.
+                    If vercnt > 0 And startX = polyElement(vercnt).X Then bfCheck = 1
                     startX = polyElement(vercnt).X
                 ElseIf valPoint = 20 Then '座標値Y
                     cathCol = cathCol + 1
@@ -473,7 +474,7 @@ Partial Module mainRead
                 End If
                 First = cnt3
                 For SecondST = First + 1 To cnt - 1
-                    If transElement(First).fi = 1 Then
+                    If transElement(First).fi = 2 Then
                         rad = clsCalc.LenghtL(transElement(First).cx, transElement(First).cy, transElement(SecondST).cx, transElement(SecondST).cy)
                         ' A following element joins the run only if its radius lies within ±20% of
                         ' First's radius and its centre lies within 0.2 of that radius from

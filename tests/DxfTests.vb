@@ -89,4 +89,82 @@ Public Class DxfTests
         Assert.AreEqual("0 s(4,4) e(6,6) c(5,5) r1 a0..0", before(4))
     End Sub
 
+    ''' <summary>POLYLINE と VERTEX（"x,y" または "x,y,bulge"）、SEQEND を "|" でつないで返す。</summary>
+    Private Shared Function Polyline(ByVal closed As Boolean, ByVal ParamArray vertices As String()) As String
+        Dim ent As String = "POLYLINE|  8|0| 66|1| 70|" & If(closed, "1", "0")
+        For Each v As String In vertices
+            Dim p As String() = v.Split(","c)
+            ent &= "|  0|VERTEX|  8|0| 10|" & p(0) & "| 20|" & p(1)
+            If p.Length > 2 Then ent &= "| 42|" & p(2)
+        Next
+        Return ent & "|  0|SEQEND"
+    End Function
+
+    ''' <summary>smorthing の設定をプログラムの registry 処理で書き、テストの後で元に戻す。</summary>
+    Private Const SETTING_PATH As String = "Software\VB and VBA Program Settings\DXF_edit"
+    Private priorSmorthing As String
+    Private smorthingSet As Boolean
+
+    Private Sub SetSmorthing(ByVal value As String)
+        priorSmorthing = clsRegistly.readReg("CurrentUser", SETTING_PATH, "output", "smorthing")
+        smorthingSet = True
+        clsRegistly.writeReg("CurrentUser", SETTING_PATH, "output", "smorthing", value)
+    End Sub
+
+    <TearDown>
+    Public Sub RestoreSmorthing()
+        If Not smorthingSet Then Return
+        If priorSmorthing = "" Then
+            DeleteSetting("DXF_edit", "output", "smorthing")
+        Else
+            clsRegistly.writeReg("CurrentUser", SETTING_PATH, "output", "smorthing", priorSmorthing)
+        End If
+        smorthingSet = False
+    End Sub
+
+    <Test>
+    Public Sub Polyline_BulgeModeGivesLinesAndArcs()
+        SetSmorthing("False")
+        Dim fname As String = WriteDxf("bulge.dxf", Polyline(True, "10,10", "110,10,1", "110,60", "10,60"))
+
+        Dim result As readData = New clsMainRead().readDxf_new(fname)
+
+        CollectionAssert.AreEqual(New String() { _
+            "1 s(10,10) e(110,10) c(0,0) r0 a0..0", _
+            "2 s(0,0) e(0,0) c(110,35) r25 a-1.571..1.571", _
+            "1 s(110,60) e(10,60) c(0,0) r0 a0..0", _
+            "1 s(10,10) e(10,60) c(0,0) r0 a0..0"}, Elements())
+        Assert.AreEqual(250 + 25 * Math.PI, result.ll, 0.001)
+        StringAssert.StartsWith("noelmP" & vbCrLf & "100-1" & vbTab & "2,50-1" & vbTab & "1" & vbCrLf & "25-1" & vbTab & "1" & vbCrLf, result.co)
+    End Sub
+
+    <Test>
+    Public Sub Polyline_SmoothingFitsOneArcToArcVertices()
+        SetSmorthing("True")
+        Dim vertices As New List(Of String)
+        For deg As Integer = 0 To 90 Step 10
+            vertices.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:0.######},{1:0.######}", _
+                                       50 + 20 * Math.Cos(deg * Math.PI / 180), 50 + 20 * Math.Sin(deg * Math.PI / 180)))
+        Next
+        Dim fname As String = WriteDxf("smooth.dxf", Polyline(False, vertices.ToArray()))
+
+        Dim result As readData = New clsMainRead().readDxf_new(fname)
+
+        CollectionAssert.AreEqual(New String() {"2 s(70,50) e(50,70) c(50,50) r20 a0..1.571"}, Elements())
+        Assert.AreEqual(10 * Math.PI, result.ll, 0.001)
+    End Sub
+
+    <Test>
+    Public Sub Polyline_FirstVertexAtOriginOrAtPreviousEndIsKept()
+        SetSmorthing("False")
+        Dim fname As String = WriteDxf("first.dxf", Polyline(False, "0,0", "10,0", "10,10"), Polyline(False, "10,10", "20,10"))
+
+        Call New clsMainRead().readDxf_new(fname)
+
+        CollectionAssert.AreEqual(New String() { _
+            "1 s(0,0) e(10,0) c(0,0) r0 a0..0", _
+            "1 s(10,0) e(10,10) c(0,0) r0 a0..0", _
+            "1 s(10,10) e(20,10) c(0,0) r0 a0..0"}, Elements())
+    End Sub
+
 End Class
