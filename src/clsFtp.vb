@@ -158,17 +158,17 @@ Public Class clsFtp
 
         'Upload先のFTPディレクトリが存在しない場合:New
         ftp = New Net.WebClient
-        ftp.Credentials = New Net.NetworkCredential("user", "xxxxxxxx")
+        ftp.Credentials = New Net.NetworkCredential(userName, passWord)
 
         'Folder一覧をソート
         Array.Sort(targetDirs)
         '全フォルダ分繰り返し
         For Each dir As String In targetDirs
             'アップ先のFTPフォルダを作成
-            csvresult = "ftp://files.example/uploadTest" + dir.Replace(TargetRootPath, "").Replace("\", "/")
+            csvresult = saveFile + dir.Replace(TargetRootPath, "").Replace("\", "/")
 
             ' Errors are swallowed, so an already existing server directory does not stop the run.
-            MkDir(csvresult)
+            MkDir(csvresult, userName, passWord)
 
             '存在する全ファイルを取得
             lines = System.IO.Directory.GetFiles(dir _
@@ -197,7 +197,7 @@ Public Class clsFtp
         Return fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase)
     End Function
 
-    Private Shared Sub MkDir(ByVal path As String)
+    Private Shared Sub MkDir(ByVal path As String, ByVal userName As String, ByVal passWord As String)
         Dim ftp As System.Net.FtpWebRequest = Nothing
         Dim response As System.Net.FtpWebResponse = Nothing
 
@@ -208,7 +208,7 @@ Public Class clsFtp
             ftp = CType(System.Net.WebRequest.Create(path), System.Net.FtpWebRequest)
 
             '接続するユーザー名、パスワードを設定
-            ftp.Credentials = New System.Net.NetworkCredential("user", "xxxxxxxx")
+            ftp.Credentials = New System.Net.NetworkCredential(userName, passWord)
 
             '要求する動作を指定 MKD:ディレクトリ作成
             ftp.Method = "MKD"
