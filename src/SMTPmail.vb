@@ -161,7 +161,7 @@ ByVal smtpAuth As String, ByVal userName As String, ByVal passStr As String) As 
             End If
 
             '(3)クライアントEHLOコマンドを送信
-            Me.SendData("EHLO" & vbCrLf)
+            Me.SendData("EHLO " & System.Net.Dns.GetHostName() & vbCrLf)
             Me.ReceiveData()
             ' A 501 reply is let through as well as 250, so the session goes on to AUTH or MAIL
             ' FROM after either one.

@@ -8,7 +8,8 @@ from aiosmtpd.smtp import AuthResult
 port, maildir, user, password = int(sys.argv[1]), sys.argv[2], sys.argv[3], sys.argv[4]
 
 def check(server, session, envelope, mechanism, data):
-    return AuthResult(success=(data.login.decode() == user and data.password.decode() == password))
+    ok = data.login.decode() == user and data.password.decode() == password
+    return AuthResult(success=ok, handled=False)
 
 controller = Controller(Mailbox(maildir), hostname="127.0.0.1", port=port,
                         authenticator=check, auth_require_tls=False)
