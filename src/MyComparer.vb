@@ -21,7 +21,7 @@ Public Class MyComparer
         If (Key = SortKey.elmKind) Then
             result = String.Compare(cX.elmKind, cY.elmKind)
         ElseIf (Key = SortKey.elmLenght) Then
-            result = cX.elmLenght - cY.elmLenght
+            result = Math.Sign(cX.elmLenght - cY.elmLenght)
         End If
 
         ' Negating flips the order; any other Order, including SortOrder.None, keeps the ascending

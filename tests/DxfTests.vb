@@ -167,4 +167,40 @@ Public Class DxfTests
             "1 s(10,10) e(20,10) c(0,0) r0 a0..0"}, Elements())
     End Sub
 
+    <Test>
+    Public Sub Rules_GeometryNumbersAndGrouping()
+        '3点からの円：半円と一直線上の3点
+        Dim half As threePntData = New clsThreePoint().cir_3Point(1, 0, 0, 1, -1, 0)
+        Assert.IsTrue(half.er)
+        Assert.AreEqual(0, half.cx, 0.000001)
+        Assert.AreEqual(0, half.cy, 0.000001)
+        Assert.AreEqual(1, half.ra, 0.000001)
+        Assert.AreEqual(1, half.bu, 0.000001)
+        Assert.IsFalse(New clsThreePoint().cir_3Point(0, 0, 1, 1, 2, 2).er)
+
+        'バルジ1の弦は、その上の半円
+        Dim arc As threePntData = New clsDxfConv().getArc(1, 0, -1, 0, 1)
+        Assert.That(New Double() {arc.cx, arc.cy, arc.ra, arc.sa, arc.ea, arc.mx, arc.my}, _
+                    [Is].EqualTo(New Double() {0, 0, 1, 0, Math.PI, 0, 1}).Within(0.000001), "cx cy ra sa ea mx my")
+
+        'ARC の角度：300°から60°は -60°から60°
+        Dim fname As String = WriteDxf("arc.dxf", "ARC|  8|0| 62|1| 10|0.0| 20|0.0| 40|1.0| 50|300.0| 51|60.0")
+        Call New clsMainRead().readDxf_new(fname)
+        Assert.AreEqual(-Math.PI / 3, dxfElem(0).sa, 0.000001)
+        Assert.AreEqual(Math.PI / 3, dxfElem(0).ea, 0.000001)
+
+        '数値の桁そろえ
+        Dim fo As New clsFileOperate
+        Assert.AreEqual("1.500000", fo.numberTrim("1.5"))
+        Assert.AreEqual("12.000000", fo.numberTrim("12"))
+        Assert.AreEqual("0.250000", fo.numberTrim(".25"))
+        Assert.AreEqual("123.456789", fo.numberTrim("1.2345678912E+02"))
+
+        '集計：同じ長さと色の線はまとめて数え、長いものから
+        fname = WriteDxf("group.dxf", "LINE| 62|1| 10|0| 20|0| 11|10.25| 21|0", "LINE| 62|1| 10|0| 20|0| 11|10| 21|0", _
+                         "LINE| 62|1| 10|0| 20|0| 11|20| 21|0", "LINE| 62|1| 10|0| 20|0| 11|10.25| 21|0")
+        StringAssert.Contains(vbCrLf & "20-1" & vbTab & "1,10.25-1" & vbTab & "2,10-1" & vbTab & "1" & vbCrLf, _
+                              New clsMainRead().readDxf_new(fname).co)
+    End Sub
+
 End Class
