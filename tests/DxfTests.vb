@@ -30,11 +30,11 @@ Public Class DxfTests
         Return fname
     End Function
 
-    Friend Const SAMPLE_LINE1 As String = "LINE|  8|0| 62|1| 10|0.0| 20|0.0| 11|10.0| 21|0.0"
-    Friend Const SAMPLE_LINE2 As String = "LINE|  8|0| 62|1| 10|0.0| 20|5.0| 11|10.0| 21|5.0"
-    Friend Const SAMPLE_ARC As String = "ARC|  8|0| 62|2| 10|0.0| 20|0.0| 40|5.0| 50|0.0| 51|90.0"
-    Friend Const SAMPLE_CIRCLE As String = "CIRCLE|  8|0| 62|3| 10|20.0| 20|20.0| 40|2.0"
-    Friend Const SAMPLE_POINT As String = "POINT|  8|0| 62|4| 10|5.0| 20|5.0"
+    Private Const SAMPLE_LINE1 As String = "LINE|  8|0| 62|1| 10|0.0| 20|0.0| 11|10.0| 21|0.0"
+    Private Const SAMPLE_LINE2 As String = "LINE|  8|0| 62|1| 10|0.0| 20|5.0| 11|10.0| 21|5.0"
+    Private Const SAMPLE_ARC As String = "ARC|  8|0| 62|2| 10|0.0| 20|0.0| 40|5.0| 50|0.0| 51|90.0"
+    Private Const SAMPLE_CIRCLE As String = "CIRCLE|  8|0| 62|3| 10|20.0| 20|20.0| 40|2.0"
+    Private Const SAMPLE_POINT As String = "POINT|  8|0| 62|4| 10|5.0| 20|5.0"
 
     Private Shared ReadOnly sampleSummary As String = _
         "0-4" & vbTab & "1" & vbCrLf & _
