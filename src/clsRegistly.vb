@@ -37,9 +37,9 @@ Public Class clsRegistly
     Public Shared Sub writeCurrentUser2(ByVal path As String, ByVal keys As String, _
        ByVal subkey As String, ByVal parame As String)
         Dim rk2 As Microsoft.Win32.RegistryKey = _
-            Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\test\sub")
+            Microsoft.Win32.Registry.CurrentUser.CreateSubKey(path & "\" & keys & "\" & subkey)
         ' ExpandString kind stores the text unexpanded; expansion happens only when it is read.
-        rk2.SetValue("ExpandString", "%windir%", Microsoft.Win32.RegistryValueKind.ExpandString)
+        rk2.SetValue("ExpandString", parame, Microsoft.Win32.RegistryValueKind.ExpandString)
         ' QWord kind stores 1000 as a 64-bit registry value.
         rk2.SetValue("QWord", 1000, Microsoft.Win32.RegistryValueKind.QWord)
         rk2.Close()
@@ -71,6 +71,7 @@ Public Class clsRegistly
         ' returned as an empty string.
         Try
             Dim rc As String = CStr(rk.GetValue(subkey))
+            rk.Close()
             Return rc
         Catch ex As Exception
             Return ""
@@ -82,7 +83,7 @@ Public Class clsRegistly
           ByVal subkey As String) As String
         ' CurrentUserの部分
         Dim rk2 As Microsoft.Win32.RegistryKey = _
-            Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\test\sub", False)
+            Microsoft.Win32.Registry.CurrentUser.OpenSubKey(path & "\" & keys & "\" & subkey, False)
         ' A missing key gives Nothing here rather than an empty string.
         If rk2 Is Nothing Then
             Return Nothing
@@ -99,6 +100,7 @@ Public Class clsRegistly
 
         '値の書き込みや、すべての子キーを閉じる
         rk2.Close()
+        Return mystr
     End Function
 
     ''' <summary>
@@ -124,15 +126,17 @@ Public Class clsRegistly
                 rk = Microsoft.Win32.Registry.PerformanceData.OpenSubKey(path & "\" & keys, True)
         End Select
 
+        ' A missing key leaves rk as Nothing, and there is nothing to delete.
+        If rk Is Nothing Then Exit Sub
         '値の削除
-        rk.DeleteValue("string")
+        rk.DeleteValue(subkey, False)
         '子キーの削除
-        rk.DeleteSubKey("sub")
+        rk.DeleteSubKey(subkey, False)
         rk.Close()
 
-        ' This always removes Software\test and every child key under CurrentUser, whatever
-        ' rootKey was passed.
-        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\test")
+        ' This removes the key path\keys and every child key under it, in the hive rootKey names.
+        Microsoft.Win32.RegistryKey.OpenBaseKey([Enum].Parse(GetType(Microsoft.Win32.RegistryHive), rootKey), _
+            Microsoft.Win32.RegistryView.Default).DeleteSubKeyTree(path & "\" & keys, False)
 
         Select Case rootKey
             Case Is = "ClassesRoot"
@@ -148,6 +152,7 @@ Public Class clsRegistly
             Case Is = "PerformanceData"
                 rk = Microsoft.Win32.Registry.PerformanceData.OpenSubKey(path & "\" & keys)
         End Select
+        If Not rk Is Nothing Then rk.Close()
 
     End Sub
 End Class

@@ -18,17 +18,25 @@ Public Class RegistryTests
     End Sub
 
     <Test>
-    Public Sub CurrentUser2Set_LeavesNoSoftwareTestBehind()
-        clsRegistly.writeReg("CurrentUser", "Software", "test", "string", "x")
-        clsRegistly.writeCurrentUser2("Software", "test", "sub", "x")
-        Using written As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\test\sub")
-            Assert.AreEqual(1000L, written.GetValue("QWord"))
-        End Using
-        clsRegistly.readCurrentUser2("Software", "test", "sub")
+    Public Sub CurrentUser2_WritesReadsAndDeletesTheGivenKeyOnly()
+        Dim keys As String = Guid.NewGuid().ToString("N")
+        Try
+            clsRegistly.writeReg("CurrentUser", "Software\DXF_edit_test", "other", "name", "x")
+            clsRegistly.writeCurrentUser2("Software\DXF_edit_test", keys, "sub", "%windir%\dxf")
+            Using written As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\DXF_edit_test\" & keys & "\sub")
+                Assert.AreEqual(1000L, written.GetValue("QWord"))
+            End Using
+            Assert.AreEqual("%windir%\dxf", clsRegistly.readCurrentUser2("Software\DXF_edit_test", keys, "sub"))
 
-        clsRegistly.delCurrentUser("CurrentUser", "Software", "test", "sub")
+            clsRegistly.delCurrentUser("CurrentUser", "Software\DXF_edit_test", keys, "sub")
+            '無いキーの削除は何もしない
+            clsRegistly.delCurrentUser("CurrentUser", "Software\DXF_edit_test", keys, "sub")
 
-        Assert.IsNull(Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\test"))
+            Assert.IsNull(Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\DXF_edit_test\" & keys))
+            Assert.AreEqual("x", clsRegistly.readReg("CurrentUser", "Software\DXF_edit_test", "other", "name"))
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\DXF_edit_test", False)
+        End Try
     End Sub
 
 End Class
