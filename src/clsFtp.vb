@@ -28,6 +28,8 @@ Public Class clsFtp
 
         ''WebClientの生成
         Dim wc As New Net.WebClient
+        Form1.ProgressBar1.Maximum = tergetFile.Length
+        Form1.ProgressBar1.Value = startIndex
         For i As Int16 = startIndex To tergetFile.Length - 1
             ' Entries of two characters or fewer are skipped, which includes blanks, "." and "..".
             If tergetFile(i).Length > 2 Then
@@ -121,6 +123,8 @@ Public Class clsFtp
         ''ログインユーザーとパスワードを指定
         wc.Credentials = New Net.NetworkCredential(userName, passWord)
         fileUPload = 0
+        Form1.ProgressBar1.Maximum = tergetFile.Length
+        Form1.ProgressBar1.Value = 0
         ' The first failure ends the loop, and the count of files uploaded so far is returned.
         Try
 
@@ -155,6 +159,9 @@ Public Class clsFtp
         Dim TargetRootPath As String = tergetFolder
         '対象のフォルダにあるフォルダの一覧を取得する
         Dim targetDirs() As String = System.IO.Directory.GetDirectories(TargetRootPath, "*", System.IO.SearchOption.AllDirectories)
+        '対象のフォルダ自身のファイルもアップロードする
+        ReDim Preserve targetDirs(targetDirs.Length)
+        targetDirs(targetDirs.Length - 1) = TargetRootPath
 
         'Upload先のFTPディレクトリが存在しない場合:New
         ftp = New Net.WebClient
@@ -163,25 +170,28 @@ Public Class clsFtp
         'Folder一覧をソート
         Array.Sort(targetDirs)
         '全フォルダ分繰り返し
-        For Each dir As String In targetDirs
-            'アップ先のFTPフォルダを作成
-            csvresult = saveFile + dir.Replace(TargetRootPath, "").Replace("\", "/")
+        Try
+            For Each dir As String In targetDirs
+                'アップ先のFTPフォルダを作成
+                csvresult = saveFile + dir.Replace(TargetRootPath, "").Replace("\", "/")
 
-            ' Errors are swallowed, so an already existing server directory does not stop the run.
-            MkDir(csvresult, userName, passWord)
+                ' Errors are swallowed, so an already existing server directory does not stop the run.
+                MkDir(csvresult, userName, passWord)
 
-            '存在する全ファイルを取得
-            lines = System.IO.Directory.GetFiles(dir _
-                                                 , "*" _
-                         , System.IO.SearchOption.TopDirectoryOnly)
-            'ファイル
+                '存在する全ファイルを取得
+                lines = System.IO.Directory.GetFiles(dir _
+                                                     , "*" _
+                             , System.IO.SearchOption.TopDirectoryOnly)
+                'ファイル
 
-            For Each line As String In lines
-                'アップロード
-                ftp.UploadFile(csvresult + "/" + System.IO.Path.GetFileName(line), line)
+                For Each line As String In lines
+                    'アップロード
+                    ftp.UploadFile(csvresult + "/" + System.IO.Path.GetFileName(line), line)
+                Next
             Next
-        Next
-        ftp.Dispose()
+        Finally
+            ftp.Dispose()
+        End Try
         MessageBox.Show("処理が終了しました")
 
     End Function
@@ -259,49 +269,53 @@ Public Class clsFtp
         Dim ftpstr As StreamReader
 
         ftpstr = New StreamReader(ftpres.GetResponseStream())
+        Try
 
-        ''ファイル一覧を読み込み
-        Dim res As String = ftpstr.ReadToEnd()
+            ''ファイル一覧を読み込み
+            Dim res As String = ftpstr.ReadToEnd()
 
-        ' NewLineで分割
-        tmpfilelist = res.Split(vbCr)
-        '空白部分を削除する
-        tmpresult = Nothing
-        ' Splitting on CR alone leaves each later entry starting with LF. So the first entry needs
-        ' more than 1 character and later ones more than 2. For example, "a.txt\r\nb.txt\r\n"
-        ' gives "a.txt", "\nb.txt" and a dropped "\n".
-        For Each tmpfileadrs In tmpfilelist
+            ' NewLineで分割
+            tmpfilelist = res.Split(vbCr)
+            '空白部分を削除する
+            tmpresult = Nothing
+            ' Splitting on CR alone leaves each later entry starting with LF. So the first entry needs
+            ' more than 1 character and later ones more than 2. For example, "a.txt\r\nb.txt\r\n"
+            ' gives "a.txt", "\nb.txt" and a dropped "\n".
+            For Each tmpfileadrs In tmpfilelist
 
-            If tmpresult Is Nothing And tmpfileadrs.Length > 1 Then
-                ReDim tmpresult(0)
-                tmpresult(tmpresult.Length - 1) = tmpfileadrs
-            ElseIf tmpfileadrs.Length > 2 Then
-                ReDim Preserve tmpresult(tmpresult.Length)
-                tmpresult(tmpresult.Length - 1) = tmpfileadrs
-            End If
-        Next
+                If tmpresult Is Nothing And tmpfileadrs.Length > 1 Then
+                    ReDim tmpresult(0)
+                    tmpresult(tmpresult.Length - 1) = tmpfileadrs
+                ElseIf tmpfileadrs.Length > 2 Then
+                    ReDim Preserve tmpresult(tmpresult.Length)
+                    tmpresult(tmpresult.Length - 1) = tmpfileadrs
+                End If
+            Next
 
-        Dim result() As String
-        ' An empty listing leaves tmpresult Nothing, so this line throws.
-        ReDim result((tmpresult.Length) - 1)
-        For tmpVoid = 0 To (tmpresult.Length - 1)
-            ' Removes the LF left at the start of each entry by the CR split.
-            tmpStr2 = tmpresult(tmpVoid).Replace(vbCrLf, "")
-            tmpStr2 = tmpStr2.Replace(vbLf, "")
-            tmpStr2 = tmpStr2.Replace(vbCr, "")
-            tmpresult(tmpVoid) = tmpStr2
-        Next
+            Dim result() As String
+            ' An empty listing leaves tmpresult Nothing, and gives an empty list.
+            If tmpresult Is Nothing Then ReDim tmpresult(-1)
+            ReDim result((tmpresult.Length) - 1)
+            For tmpVoid = 0 To (tmpresult.Length - 1)
+                ' Removes the LF left at the start of each entry by the CR split.
+                tmpStr2 = tmpresult(tmpVoid).Replace(vbCrLf, "")
+                tmpStr2 = tmpStr2.Replace(vbLf, "")
+                tmpStr2 = tmpStr2.Replace(vbCr, "")
+                tmpresult(tmpVoid) = tmpStr2
+            Next
 
-        result = tmpresult
+            result = tmpresult
 
 
-        Console.WriteLine(res)
+            Console.WriteLine(res)
 
-        ftpstr.Close()
-        Console.WriteLine("{0}: {1}", ftpres.StatusCode, ftpres.StatusDescription)
-        ftpres.Close()
+            Console.WriteLine("{0}: {1}", ftpres.StatusCode, ftpres.StatusDescription)
 
-        Return result
+            Return result
+        Finally
+            ftpstr.Close()
+            ftpres.Close()
+        End Try
 
     End Function
 
@@ -318,6 +332,7 @@ Public Class clsFtp
         Dim ftpres As FtpWebResponse
         Dim tmpErr As Exception
         ' Deletion stops at the first failing file, and the remaining files stay on the server.
+        ' The result is the number of files deleted, so a caller can tell a failure.
         For Each tmpString In tergetFile
             Try
                 ' 要求の設定
@@ -328,8 +343,10 @@ Public Class clsFtp
                 ' 要求する動作を指定
                 ftp.Method = WebRequestMethods.Ftp.DeleteFile
 
-                ' 応答の取得
+                ' 応答の取得（前の応答は閉じる）
+                If Not ftpres Is Nothing Then ftpres.Close()
                 ftpres = CType(ftp.GetResponse(), FtpWebResponse)
+                delFiles = delFiles + 1
 
             Catch tmpErr
                 Exit For

@@ -43,12 +43,26 @@ Public Class FtpTests
     End Sub
 
     <Test>
-    Public Sub GetFiles_ListsTheServerFolder()
+    Public Sub FileUpload_SendsMoreFilesThanTheProgressBarsFirstRange()
+        Dim files As New List(Of String)
+        For i As Integer = 1 To 102
+            files.Add(Path.Combine(local, "p" & i & ".dxf"))
+            File.WriteAllText(files(files.Count - 1), "data")
+        Next
+
+        Assert.AreEqual(102, clsFtp.fileUPload(files.ToArray(), serverUrl, User, Pass, False, False, True))
+        Assert.AreEqual(102, Directory.GetFiles(serverDir).Length)
+    End Sub
+
+    <Test>
+    Public Sub GetFiles_ListsTheServerFolderAndNothingForAnEmptyOne()
         PutOnServer("a.dxf", "b.dxf")
+        Directory.CreateDirectory(Path.Combine(serverDir, "empty"))
 
         Dim names As String() = clsFtp.getFiles(serverUrl, User, Pass, False, True)
 
-        CollectionAssert.AreEquivalent(New String() {"a.dxf", "b.dxf"}, names)
+        CollectionAssert.AreEquivalent(New String() {"a.dxf", "b.dxf", "empty"}, names)
+        CollectionAssert.IsEmpty(clsFtp.getFiles(serverUrl & "empty/", User, Pass, False, True))
     End Sub
 
     <Test>
@@ -88,6 +102,7 @@ Public Class FtpTests
     Public Sub DirectoyUp_UploadsTheTreeUnderTheServerFolder()
         Dim tree As String = Path.Combine(local, "tree")
         Directory.CreateDirectory(Path.Combine(tree, "sub"))
+        File.WriteAllText(Path.Combine(local, "top.dxf"), "data of top.dxf")
         File.WriteAllText(Path.Combine(tree, "c.dxf"), "data of c.dxf")
         File.WriteAllText(Path.Combine(tree, "sub", "d.dxf"), "data of d.dxf")
 
@@ -105,6 +120,7 @@ Public Class FtpTests
             closer.Stop()
         End Try
 
+        Assert.AreEqual("data of top.dxf", File.ReadAllText(Path.Combine(serverDir, "top.dxf")))
         Assert.AreEqual("data of c.dxf", File.ReadAllText(Path.Combine(serverDir, "tree", "c.dxf")))
         Assert.AreEqual("data of d.dxf", File.ReadAllText(Path.Combine(serverDir, "tree", "sub", "d.dxf")))
     End Sub
