@@ -590,7 +590,7 @@ Partial Module mainRead
             If Kakudo = 0 Then
                 convNetAng = 0
             ElseIf Kakudo > 0 Then
-                convNetAng = 360 - Kakudo
+                convNetAng = (pi * 2) - Kakudo
             End If
         End Function
     End Class

@@ -91,7 +91,7 @@ Partial Module mainRead
 
             ' Every branch below follows one rule. A positive bulge (vecString 0) takes the centre
             ' on the left of the direction from start to end, and any other bulge takes it on the
-            ' right. Only candidate 4,5 is tested, and 6,7 is taken when that test fails. Here
+            ' right; a bulge over 1 is turned to the other side after the branches. Only candidate 4,5 is tested, and 6,7 is taken when that test fails. Here
             ' start is left of end, so left means above the chord line. When start and end
             ' coincide no branch matches and the centre stays at (0,0).
             If stpointX < enpointX And stpointY <> enpointY Then
@@ -225,6 +225,13 @@ Partial Module mainRead
                 End Select
             End If
 
+            ' A bulge over 1 is an arc larger than a semicircle, whose centre lies on the other side
+            ' of the chord: the other candidate, mirrored through the chord midpoint.
+            If Math.Abs(polyMount) > 1 Then
+                fmenpointX = 2 * cacPoint - fmenpointX
+                fmenpointY = 2 * y - fmenpointY
+            End If
+
             threePnt.cx = fmenpointX
             threePnt.cy = fmenpointY
 
@@ -263,10 +270,10 @@ Partial Module mainRead
                     End If
             End Select
 
-            threePnt.ci = threePnt.ra * 2 * pi * (threePnt.ea - threePnt.sa) / 360
+            threePnt.ci = threePnt.ra * 2 * pi * (threePnt.ea - threePnt.sa) / (2 * pi)
 
             cacPoint = threePnt.sa + (threePnt.ea - threePnt.sa) / 2
-            If cacPoint < 0 Then cacPoint = (2 * pi) - cacPoint
+            If cacPoint < 0 Then cacPoint = (2 * pi) + cacPoint
             If cacPoint > 2 * pi Then cacPoint = cacPoint - 2 * pi
             ' Each branch places the point at distance ra from the centre in direction cacPoint.
             ' Forms such as -cos(π - t) equal cos t, so the quadrant split only changes how the
@@ -398,8 +405,8 @@ Partial Module mainRead
 
             DnW1 = indStr
             DStr = Split(indStr, "E")
-            ' DNum(0) is measured before the sign and the decimal point are removed, so the zero
-            ' counts below include them.
+            ' DNum(0) is measured before the decimal point is removed, so the zero counts below
+            ' include it. The sign is taken off it below, together with the sign itself.
             DNum(0) = Len(DStr(0))
             DNum(1) = Len(DStr(1))
 
@@ -411,6 +418,7 @@ Partial Module mainRead
 
             If Val(DStr(0)) < 0 Then
                 DStr(0) = Mid(DStr(0), 2)
+                DNum(0) = DNum(0) - 1
                 posNum = False
             Else
                 posNum = True
@@ -470,25 +478,25 @@ Partial Module mainRead
                     Next
                     indConv = DStr(0) + dnW0
                 End If
+                If posNum = False Then indConv = "-" + indConv
             End If
         End Function
 
         ''' <summary>
-        ''' Writes the value as mantissa, "E" and exponent. A magnitude from 1 to under 10 is
-        ''' returned unchanged, without an "E".
+        ''' Writes the value as mantissa, "E" and exponent. A magnitude from 1 to under 10, and zero,
+        ''' are returned unchanged, without an "E".
         ''' </summary>
         Public Function addConv(ByVal addStr As String) As String
             Dim DnW0 As String
             Dim DnW1 As String
             Dim DnW2 As String
 
-            If Math.Abs(Val(addStr)) >= 1 And Math.Abs(Val(addStr)) < 10 Then
+            If Math.Abs(Val(addStr)) >= 1 And Math.Abs(Val(addStr)) < 10 Or Val(addStr) = 0 Then
                 addConv = addStr
             ElseIf Math.Abs(Val(addStr)) < 1 Then
                 ' Dividing by 1.0E+20 forces Str into exponent form, and 20 is added back to the
                 ' exponent. Example: "0.005" becomes 5E-23 and then "5E-03". Format "0#" keeps at
-                ' least two digits plus the sign. A zero input yields "0" with no "E", so Left
-                ' receives a length of -1 and throws.
+                ' least two digits plus the sign.
                 DnW0 = Trim(Str(Val(addStr) / 1.0E+20))
                 DnW1 = Mid(DnW0, InStr(DnW0, "E") + 1)
                 DnW2 = Left(DnW0, InStr(DnW0, "E") - 1)
@@ -587,7 +595,7 @@ Partial Module mainRead
             writer.Write(Chr(13) & Chr(10) & ("  0"))
             writer.Write(Chr(13) & Chr(10) & ("SECTION"))
             writer.Write(Chr(13) & Chr(10) & ("  2"))
-            writer.Write(Chr(13) & Chr(10) & ("ENDTAB"))
+            writer.Write(Chr(13) & Chr(10) & ("TABLES"))
 
             writer.Write(Chr(13) & Chr(10) & ("  0"))
             writer.Write(Chr(13) & Chr(10) & ("ENDSEC"))
@@ -732,8 +740,6 @@ Partial Module mainRead
             Dim writer As New StreamWriter(fileNmae, True, Encoding.Default)
             ' This ENDSEC is the value for the "  0" left by the last entity, or by the header
             ' when no element was written.
-            writer.Write(Chr(13) & Chr(10) & ("ENDSEC"))
-            writer.Write(Chr(13) & Chr(10) & ("0"))
             writer.Write(Chr(13) & Chr(10) & ("ENDSEC"))
             writer.Write(Chr(13) & Chr(10) & ("  0"))
             writer.Write(Chr(13) & Chr(10) & ("EOF"))

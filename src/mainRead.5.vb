@@ -57,9 +57,9 @@ Partial Module mainRead
             ElseIf lngth = 5 And decimPointLength <> 0 Then
                 numberTrim = originNbr & "0"
             ElseIf lngth > 6 And decimPointLength <> 0 Then
-                ' More than six decimals are rounded and then cut to six places after the point.
-                ' For example, "1.23456789" gives "1.234568".
-                numberTrim = Left$(Int((CDbl(originNbr) * 1000000) + 0.5) / 1000000, decimPointLength + 6)
+                ' More than six decimals are rounded and written with six places after the point.
+                ' For example, "1.23456789" gives "1.234568" and "1.0000001" gives "1.000000".
+                numberTrim = Format(Int((CDbl(originNbr) * 1000000) + 0.5) / 1000000, "0.000000")
             ElseIf decimPointLength = 0 Then
                 numberTrim = originNbr & ".000000"
             Else
@@ -82,17 +82,15 @@ Partial Module mainRead
 
             If openMode Then
                 If cutFlg Then
-                    ' GetAttr needs an existing path. The equality test treats a path as a folder
-                    ' only when Directory is its sole attribute, so a folder with another flag
-                    ' set, such as read-only, takes the file branch.
-                    If GetAttr(fileStr) = vbDirectory Then
+                    ' GetAttr needs an existing path. A folder is taken by its Directory flag,
+                    ' whatever other flags, such as read-only, are set with it.
+                    If (GetAttr(fileStr) And vbDirectory) = vbDirectory Then
                         If InStr(fileStr, "\") = 0 Then
                             Parts = Split(fileStr, ":")
-                            ' A folder path ending in "\" has an empty last part, so "C:\a\" gives
-                            ' just "\".
                             fileStr_cut = Parts(UBound(Parts)) & "\"
                         Else
-                            Parts = Split(fileStr, "\")
+                            ' A folder path ending in "\" is trimmed first, so "C:\a\" gives "a\".
+                            Parts = Split(fileStr.TrimEnd("\"c), "\")
                             fileStr_cut = Parts(UBound(Parts)) & "\"
                         End If
                     Else
@@ -105,7 +103,7 @@ Partial Module mainRead
                         End If
                     End If
                 Else
-                    If GetAttr(fileStr) = vbDirectory Then
+                    If (GetAttr(fileStr) And vbDirectory) = vbDirectory Then
                         fileStr_cut = fileStr & "\"
                     Else
 
@@ -322,7 +320,7 @@ Partial Module mainRead
                 veryflg = True
             ElseIf midX = endX And midY = endY Then
                 veryflg = True
-            ElseIf startX = midX Or startY = midY Then
+            ElseIf startX = midX Then
                 ' Each branch takes as the first bisector a pair of points whose x values differ,
                 ' because bb(1) is a divisor below. When startX equals midX, the start–mid pair
                 ' would give bb(1) = 0, so the mid–end pair is used instead.
@@ -369,6 +367,11 @@ Partial Module mainRead
                 bb(3) = startX ^ 2 + startY ^ 2 - endX ^ 2 - endY ^ 2
                 bb(4) = 2 * (endX - startX)
                 bb(5) = 2 * (endY - startY)
+            End If
+            ' Two equal points give no circle.
+            If veryflg Then
+                threePnt_1.er = False
+                Exit Function
             End If
 
             '線の傾きを求める
@@ -588,7 +591,7 @@ Partial Module mainRead
             Dim zay(2) As Double
             Dim rayLen(2) As Double
             Dim c As New clsCommonCalc
-            Dim chRadiusInteg As Single
+            Dim chRadiusInteg As Double
             Dim globalFlag As Integer
 
             '   何遍目の円かを判断する
@@ -609,11 +612,17 @@ Partial Module mainRead
                 ' then solves x^2 - bb(2)*x + bb(1) = 0, and its two roots are the candidates.
                 bb(1) = (firstY - bb(0)) ^ 2 + (firstX ^ 2) - (rootRadius ^ 2)
                 bb(2) = 2 * firstX
+                ' A radius shorter than half the chord is clamped as in the last branch.
+                If (bb(2)) ^ 2 - 4 * bb(1) < 0 Then
+                    chRadiusInteg = 0
+                Else
+                    chRadiusInteg = (bb(2)) ^ 2 - 4 * bb(1)
+                End If
                 zay(0) = bb(0)
-                zax(0) = ((bb(2)) - Math.Sqrt((bb(2)) ^ 2 - 4 * bb(1))) / 2
+                zax(0) = ((bb(2)) - Math.Sqrt(chRadiusInteg)) / 2
                 rayLen(0) = c.LenghtL(zax(0), zay(0), rootpointX, rootpointY)
                 zay(1) = bb(0)
-                zax(1) = ((bb(2)) + Math.Sqrt((bb(2)) ^ 2 - 4 * bb(1))) / 2
+                zax(1) = ((bb(2)) + Math.Sqrt(chRadiusInteg)) / 2
                 rayLen(1) = c.LenghtL(zax(1), zay(1), rootpointX, rootpointY)
             ElseIf firstY = secondY Then
                 ' X = k Y + p
@@ -623,10 +632,15 @@ Partial Module mainRead
                 ' the centre y solves y^2 - bb(2)*y + bb(1) = 0.
                 bb(1) = (firstX - bb(0)) ^ 2 + (firstY ^ 2) - (rootRadius ^ 2)
                 bb(2) = 2 * firstY
-                zay(0) = ((bb(2)) - Math.Sqrt((bb(2)) ^ 2 - 4 * bb(1))) / 2
+                If (bb(2)) ^ 2 - 4 * bb(1) < 0 Then
+                    chRadiusInteg = 0
+                Else
+                    chRadiusInteg = (bb(2)) ^ 2 - 4 * bb(1)
+                End If
+                zay(0) = ((bb(2)) - Math.Sqrt(chRadiusInteg)) / 2
                 zax(0) = bb(0)
                 rayLen(0) = c.LenghtL(zax(0), zay(0), rootpointX, rootpointY)
-                zay(1) = ((bb(2)) + Math.Sqrt((bb(2)) ^ 2 - 4 * bb(1))) / 2
+                zay(1) = ((bb(2)) + Math.Sqrt(chRadiusInteg)) / 2
                 zax(1) = bb(0)
                 rayLen(1) = c.LenghtL(zax(1), zay(1), rootpointX, rootpointY)
             Else
@@ -682,9 +696,9 @@ Partial Module mainRead
                     ' 逆転
                     If cangl = 0 And bangl = 0 Then
                         cir_2Point.sa = cangl
-                        cir_2Point.ea = 360
+                        cir_2Point.ea = 2 * pi
                     ElseIf cangl > bangl Then
-                        cir_2Point.sa = cangl - 360
+                        cir_2Point.sa = cangl - 2 * pi
                         cir_2Point.ea = bangl
                     Else
                         cir_2Point.sa = cangl
@@ -694,9 +708,9 @@ Partial Module mainRead
                     '  逆進
                     If cangl = 0 And bangl = 0 Then
                         cir_2Point.sa = bangl
-                        cir_2Point.ea = 360
+                        cir_2Point.ea = 2 * pi
                     ElseIf cangl < bangl Then
-                        cir_2Point.sa = bangl - 360
+                        cir_2Point.sa = bangl - 2 * pi
                         cir_2Point.ea = cangl
                     Else
                         cir_2Point.sa = bangl

@@ -83,6 +83,9 @@ Public Class DxfTests
 
         Call New clsFileOperate().writedxf(saved)
         Dim again As readData = New clsMainRead().readDxf_new(saved)
+        Dim text As String() = File.ReadAllLines(saved)
+        CollectionAssert.Contains(text, "TABLES")
+        Assert.AreEqual(text.Count(Function(l) l = "SECTION"), text.Count(Function(l) l = "ENDSEC"))
 
         CollectionAssert.AreEqual(before, Elements())
         Assert.AreEqual(first.co, again.co)
@@ -182,6 +185,27 @@ Public Class DxfTests
         Dim arc As threePntData = New clsDxfConv().getArc(1, 0, -1, 0, 1)
         Assert.That(New Double() {arc.cx, arc.cy, arc.ra, arc.sa, arc.ea, arc.mx, arc.my}, _
                     [Is].EqualTo(New Double() {0, 0, 1, 0, Math.PI, 0, 1}).Within(0.000001), "cx cy ra sa ea mx my")
+        'バルジ2は半円より大きい円弧：中心は弦の反対側、中点は弦の下
+        arc = New clsDxfConv().getArc(0, 0, 10, 0, 2)
+        Dim sweep As Double = 4 * Math.Atan(2)
+        Assert.That(New Double() {arc.cx, arc.cy, arc.ra, arc.ea - arc.sa, arc.ci, arc.mx, arc.my}, _
+                    [Is].EqualTo(New Double() {5, -3.75, 6.25, sweep, 6.25 * sweep, 5, -10}).Within(0.000001), "cx cy ra sweep ci mx my")
+
+        '同じ点を含む3点、直角三角形の3点
+        Assert.IsFalse(New clsThreePoint().cir_3Point(0, 0, 0, 0, 1, 1).er)
+        Dim corner As threePntData = New clsThreePoint().cir_3Point(0, 0, 2, 0, 2, 2)
+        Assert.IsTrue(corner.er)
+        Assert.AreEqual(1, corner.cx, 0.000001)
+        Assert.AreEqual(1, corner.cy, 0.000001)
+
+        '2点からの円：角度はラジアン、半径が足りなければ中点
+        Dim two As twoPntData = New clsTwoPoint().cir_2Point(0, 1, 1, 0, 0, 0, 1)
+        Assert.AreEqual(-1.5 * Math.PI, two.sa, 0.000001)
+        Assert.AreEqual(0, two.ea, 0.000001)
+        two = New clsTwoPoint().cir_2Point(0, 0, 0, 4, 1, 2, 1)
+        Assert.AreEqual(0, two.nx, 0.000001)
+        Assert.AreEqual(2, two.ny, 0.000001)
+        Assert.AreEqual(1.5 * Math.PI, New clsCommonCalc().convNetAng(Math.PI / 2), 0.000001)
 
         'ARC の角度：300°から60°は -60°から60°
         Dim fname As String = WriteDxf("arc.dxf", "ARC|  8|0| 62|1| 10|0.0| 20|0.0| 40|1.0| 50|300.0| 51|60.0")
@@ -195,6 +219,15 @@ Public Class DxfTests
         Assert.AreEqual("12.000000", fo.numberTrim("12"))
         Assert.AreEqual("0.250000", fo.numberTrim(".25"))
         Assert.AreEqual("123.456789", fo.numberTrim("1.2345678912E+02"))
+        Dim conv As New clsDxfConv
+        Assert.AreEqual("-1500", conv.indConv(conv.addConv("-1500")))
+        Assert.AreEqual("0", conv.addConv("0"))
+
+        '読取り専用や隠し属性のあるフォルダもフォルダとして扱う
+        Dim hidden As String = Path.Combine(work, ".dxf")
+        Directory.CreateDirectory(hidden)
+        Assert.AreNotEqual(FileAttribute.Directory, GetAttr(hidden))
+        Assert.AreEqual(".dxf\", fo.fileCut(work & "\.dxf", True, True))
 
         '集計：同じ長さと色の線はまとめて数え、長いものから
         fname = WriteDxf("group.dxf", "LINE| 62|1| 10|0| 20|0| 11|10.25| 21|0", "LINE| 62|1| 10|0| 20|0| 11|10| 21|0", _
