@@ -134,14 +134,14 @@ Public Structure drawData
             Case Is = "fi"
                 fi = CInt(limData)
             Case Is = "la"
-                If Len(CInt(limData)) <> 0 Then
+                If Len(CStr(limData)) > 20 Then
                     MsgBox("レイヤ指定の文字数が規定を超えています", vbOKOnly, "固定長エラー DXF EDIT")
                     Return vbEmpty
                 Else
                     la = LSet(CInt(limData), 20)
                 End If
             Case Is = "va"
-                If Len(CInt(limData)) <> 0 Then
+                If Len(CStr(limData)) > 20 Then
                     MsgBox("線種指定の文字数が規定を超えています", vbOKOnly, "固定長エラー DXF EDIT")
                     Return vbEmpty
                 Else

@@ -68,7 +68,7 @@ Partial Module mainRead
 
                 c1 = c1 + 1
 
-            Loop Until c1 = dxfLines.Length - 1
+            Loop Until c1 >= dxfLines.Length - 1
 
             'ライン演算
             dxfElem(ec).le = objLength.LenghtL(dxfElem(ec).sx, dxfElem(ec).sy, dxfElem(ec).ex, dxfElem(ec).ey)
@@ -89,7 +89,8 @@ Partial Module mainRead
                 ReDim Preserve dxfElem(ec + 100)
             End If
 
-            ' This is the index of the code 0 line, or dxfLines.Length - 1 if the data ran out.
+            ' This is the index of the code 0 line, or dxfLines.Length - 1 or past it if the data ran
+            ' out.
             ReadLine_new = c1
 
         End Function
@@ -162,7 +163,7 @@ Partial Module mainRead
 
                 c1 = c1 + 1
 
-            Loop Until c1 = dxfLines.Length - 1
+            Loop Until c1 >= dxfLines.Length - 1
 
             ' An end angle of exactly 0 is taken as a full turn. So 90 to 0 degrees becomes 1.5708
             ' to 6.2832.
@@ -297,7 +298,7 @@ Partial Module mainRead
 
                 c1 = c1 + 1
 
-            Loop Until c1 = dxfLines.Length - 1
+            Loop Until c1 >= dxfLines.Length - 1
 
 
             '始点
@@ -370,7 +371,7 @@ Partial Module mainRead
                 Else
                     fileline = LineInput(fileNo)
                 End If
-            Loop Until EOF(1) = True
+            Loop Until EOF(fileNo) = True
 
             dxfElem(ec).ex = dxfElem(ec).sx
             dxfElem(ec).ey = dxfElem(ec).sy
@@ -460,7 +461,7 @@ Partial Module mainRead
                     ' next read on a code line.
                     fileline = LineInput(fileNo)
                 End If
-            Loop Until EOF(1) = True
+            Loop Until EOF(fileNo) = True
 
             '長さ
             obj = New clsCommonCalc

@@ -64,7 +64,7 @@ Partial Module mainRead
 
                 End If
 
-            Loop Until EOF(1)
+            Loop Until EOF(fileNo)
 
 
             '終了点角がなしの時
@@ -185,7 +185,7 @@ Partial Module mainRead
 
                 End If
 
-            Loop Until EOF(1)
+            Loop Until EOF(fileNo)
 
 
             ' For a circle, s and e hold opposite corners of its bounding square, not points on

@@ -26,7 +26,7 @@ Partial Module mainRead
         ''' Every line is echoed to the debug output while it is counted. Counting stops when Peek
         ''' returns -1 at the end of the stream.
         ''' </summary>
-        Public Function getFileLines(ByVal tergrtName As String) As Short
+        Public Function getFileLines(ByVal tergrtName As String) As Integer
             Dim data As IO.StreamReader
             data = New IO.StreamReader(tergrtName, System.Text.Encoding.Default)
             Dim rdLine As String
@@ -36,13 +36,19 @@ Partial Module mainRead
                 Debug.WriteLine(rdLine)
                 getFileLines += 1
             End While
+            data.Close()
         End Function
 
         Public Function readDxf_new(ByVal myfileName As String) As readData
 
-            ' ec is the number of filled slots in dxfElem, so both are reset before each read.
+            ' ec is the number of filled slots in dxfElem, so both are reset before each read, and
+            ' so are the size lists of the summary.
             dxfElem = Nothing
             dxfLines = Nothing
+            lineLeng = Nothing
+            arcRad = Nothing
+            circDia = Nothing
+            pointDia = Nothing
 
             ec = 0
 
@@ -300,36 +306,39 @@ Partial Module mainRead
             FileOpen(filep, myfileName, OpenMode.Input)
 
             ' In this older reader, each entity reader reads lines straight from the open file
-            ' number. The file is closed only after the whole scan.
-            Do Until EOF(filep)
-                buffer = LineInput(filep)
-                If buffer = "POINT" Then
+            ' number. The file is closed after the whole scan, or when a reader fails.
+            Try
+                Do Until EOF(filep)
+                    buffer = LineInput(filep)
+                    If buffer = "POINT" Then
 
-                    readPoint(filep)
+                        readPoint(filep)
 
-                ElseIf buffer = "POLYLINE" Then
+                    ElseIf buffer = "POLYLINE" Then
 
-                    Call mctr.readPolyline(filep)
+                        Call mctr.readPolyline(filep)
 
-                ElseIf buffer = "LINE" Then
+                    ElseIf buffer = "LINE" Then
 
-                    ReadLine(filep)
+                        ReadLine(filep)
 
-                ElseIf buffer = "ARC" Then
+                    ElseIf buffer = "ARC" Then
 
-                    ReadARC(filep)
+                        ReadARC(filep)
 
-                ElseIf buffer = "CIRCLE" Then
+                    ElseIf buffer = "CIRCLE" Then
 
-                    ReadCircle(filep)
+                        ReadCircle(filep)
 
-                ElseIf buffer = "TEXT" Then
-                End If
+                    ElseIf buffer = "TEXT" Then
+                    End If
 
-            Loop
+                Loop
 
-            Debug.WriteLine("ファイルの最後まで読み終えました")
-            FileClose(filep)
+                Debug.WriteLine("ファイルの最後まで読み終えました")
+            Finally
+                FileClose(filep)
+            End Try
 
             '要素の倍率を算出
             Call calcRaito()
@@ -385,9 +394,8 @@ Partial Module mainRead
             lmta = clcr.ruberCalc(0, ec - 1)
 
             For ng = 0 To ec - 1
-                ' This selects on the whole value of fi, not its last digit, so elements with fi
-                ' above 3 are not copied into grElm.
-                Select Case dxfElem(ng).fi
+                ' Only the last decimal digit of fi selects the kind, as in readDxf_new.
+                Select Case dxfElem(ng).fi - Int(dxfElem(ng).fi / 10) * 10
                     Case 0
                         grElm(ng).rx = dxfElem(ng).rx - lmta.ix
                         grElm(ng).ry = dxfElem(ng).ry - lmta.iy
@@ -489,7 +497,7 @@ Partial Module mainRead
                 '' データ終端は省略されていてファイルの終わりになる
                 ec2 = ec2 + 1
 
-            Loop Until ec2 = dxfLines.Length - 1
+            Loop Until ec2 >= dxfLines.Length - 1
 
 
             ' ex, ey, cx and cy must be copied from sx, sy before the box is computed, because sx

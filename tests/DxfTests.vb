@@ -54,12 +54,25 @@ Public Class DxfTests
     End Sub
 
     <Test>
-    Public Sub Open_NoEntitiesGivesNoelmLines()
+    Public Sub Open_NoEntitiesGivesNoelmLinesAlsoAfterAnotherFile()
+        Dim reader As New clsMainRead
+        Call reader.readDxf_new(WriteDxf("sample.dxf", SAMPLE_LINE1, SAMPLE_ARC))
         Dim fname As String = WriteDxf("empty.dxf")
+
+        Dim result As readData = reader.readDxf_new(fname)
+
+        Assert.AreEqual("noelmP" & vbCrLf & "noelmL" & vbCrLf & "noelmA" & vbCrLf & "noelmC" & vbCrLf & "noelmLen" & vbCrLf, result.co)
+    End Sub
+
+    <Test>
+    Public Sub Open_ReadsTheLastEntityOfAFileWithoutEof()
+        Dim fname As String = Path.Combine(work, "noeof.dxf")
+        File.WriteAllLines(fname, ("  0|SECTION|  2|ENTITIES|  0|" & SAMPLE_LINE1 & "|  0|" & SAMPLE_POINT).Split("|"c))
 
         Dim result As readData = New clsMainRead().readDxf_new(fname)
 
-        Assert.AreEqual("noelmP" & vbCrLf & "noelmL" & vbCrLf & "noelmA" & vbCrLf & "noelmC" & vbCrLf & "noelmLen" & vbCrLf, result.co)
+        StringAssert.StartsWith("0-4" & vbTab & "1" & vbCrLf & "10-1" & vbTab & "1" & vbCrLf, result.co)
+        Assert.AreEqual("0 s(4,4) e(6,6) c(5,5) r1 a0..0", Elements()(1))
     End Sub
 
     ''' <summary>読み込んだ要素の種類と座標の一覧。</summary>
@@ -219,6 +232,12 @@ Public Class DxfTests
         Assert.AreEqual("12.000000", fo.numberTrim("12"))
         Assert.AreEqual("0.250000", fo.numberTrim(".25"))
         Assert.AreEqual("123.456789", fo.numberTrim("1.2345678912E+02"))
+        Dim many As String = Path.Combine(work, "many.dxf")
+        File.WriteAllLines(many, Enumerable.Repeat("  0", 40000).ToArray())
+        Assert.AreEqual(40000, New clsMainRead().getFileLines(many))
+        Dim elm As drawData
+        elm.setdrawData("la", VariantType.Integer)
+        Assert.AreEqual(LSet("3", 20), elm.la)
         Dim conv As New clsDxfConv
         Assert.AreEqual("-1500", conv.indConv(conv.addConv("-1500")))
         Assert.AreEqual("0", conv.addConv("0"))
