@@ -109,6 +109,7 @@ Partial Module mainRead
                 ' the digits can be shifted and the sign put back in front.
                 If Val(aryStr(0)) < 0 Then
                     aryStr(0) = Mid(aryStr(0), 2)
+                    Power(0) = Power(0) - 1
                     fugou = False
                 Else
                     fugou = True
@@ -169,11 +170,14 @@ Partial Module mainRead
                         Next
                         outStr = aryStr(0) + wkStr1
                     End If
+                    If fugou = False Then outStr = "-" + outStr
                 End If
 
             End If
             ' Pads with zeros to 8 decimals. Text with no point gets ".00000000", and text that
-            ' already has 8 or more decimals is left as it is.
+            ' already has 8 or more decimals is left as it is. A bare point gets its leading zero
+            ' first, so ".5" becomes "0.50000000".
+            If Left(outStr, 1) = "." Then outStr = "0" + outStr
             lRet = InStr(outStr, ".")
             EPos = Len(outStr) - lRet
             Select Case lRet

@@ -9,12 +9,12 @@ Partial Module mainRead
 
             minusTick = outCnt - 1
             For i As Int16 = 0 To minusTick
-                ' Elements whose radius is at least convInfo.li, and all lines, are written with
-                ' end points only and no centre, angles, radius or bulge. The same threshold sends
-                ' them through makeLine in stock1.
-                If convInfo.li <= collElement(i).ra Or outElement(i).fi = 1 Then
+                ' Elements whose radius is at least convInfo.li, and all lines, are written as lines,
+                ' with end points only and no centre, angles, radius or bulge. The same threshold
+                ' sends them through makeLine in stock1.
+                If convInfo.li <= outElement(i).ra Or outElement(i).fi = 1 Then
                     '-------------------------------------for カメオの共通情報
-                    dxfElem(ec).fi = outElement(i).fi        '変換したのでラインとする。
+                    dxfElem(ec).fi = 1        '変換したのでラインとする。
                     dxfElem(ec).la = outElement(i).la        'Editlay
                     dxfElem(ec).va = outElement(i).la        'Editlay
                     dxfElem(ec).co = outElement(i).co        'Editcolor
@@ -131,13 +131,13 @@ Partial Module mainRead
                     outElement(cnt).ra = 0
                 Else
                     outElement(cnt).fi = 2                                                      'Arcとする。
-                    outElement(cnt).sx = 0
-                    outElement(cnt).sy = 0
-                    outElement(cnt).ex = 0
-                    outElement(cnt).ey = 0
+                    outElement(cnt).sx = polyElement(i).X
+                    outElement(cnt).sy = polyElement(i).Y
+                    outElement(cnt).ex = polyElement(i + 1).X
+                    outElement(cnt).ey = polyElement(i + 1).Y
 
-                    ' A nonzero bulge turns the segment into an arc. Only centre, angles and
-                    ' radius are kept, and the end points are zeroed.
+                    ' A nonzero bulge turns the segment into an arc. Its end points are the two
+                    ' vertices, and centre, angles and radius come from the bulge.
                     Dim arcSet As threePntData = convpnt.getArc(polyElement(i).X, polyElement(i).Y, polyElement(i + 1).X, polyElement(i + 1).Y, polyElement(i).bu)
                     outElement(cnt).cx = arcSet.cx                                              '中心
                     outElement(cnt).cy = arcSet.cy
@@ -173,10 +173,10 @@ Partial Module mainRead
                     outElement(cnt).ra = 0
                 Else                                                                        'Arcとする
                     outElement(cnt).fi = 2                                                  'Arcとする。
-                    outElement(cnt).sx = 0
-                    outElement(cnt).sy = 0
-                    outElement(cnt).ex = 0
-                    outElement(cnt).ey = 0
+                    outElement(cnt).sx = polyElement(vercnt - 1).X
+                    outElement(cnt).sy = polyElement(vercnt - 1).Y
+                    outElement(cnt).ex = polyElement(0).X
+                    outElement(cnt).ey = polyElement(0).Y
                     ' The closing arc runs from the last vertex back to vertex 0 and uses the last
                     ' vertex's bulge.
                     Dim arcSet As threePntData = convpnt.getArc(polyElement(vercnt - 1).X, polyElement(vercnt - 1).Y, polyElement(0).X, polyElement(0).Y, polyElement(vercnt - 1).bu)
@@ -222,9 +222,8 @@ Partial Module mainRead
         Private Sub Gousei(ByVal f_Point As Integer, ByVal s_Point As Integer, ByVal r As Double)       'f_Point 開始点　s_Point=終了点　
             Dim three As New clsThreePoint
             Dim clsTP As New clsCommonCalc
-            ' The run covers f_Point to s_Point-1. When it stops one short of the last element, it
-            ' is widened so the last element joins it.
-            If s_Point = cnt - 1 Then s_Point += 1
+            ' The run covers f_Point to s_Point-1. A run that reaches the last element is passed
+            ' with s_Point = cnt.
             ' Three entries per piece and indices up to 1000, so a run may hold at most 333
             ' pieces.
             Dim pntInf(1000) As pointInfo
@@ -344,6 +343,13 @@ Partial Module mainRead
                             End If
                         End If
                     Next
+                    ' The rest never took the summed length past f, so it is copied unchanged.
+                    If cnt_elm > 0 Then
+                        For k As Integer = ele To outCnt - 1
+                            Mama2(k)
+                        Next
+                        ip = outCnt
+                    End If
                 End If
             Loop
         End Sub                                             '20/10/9
@@ -441,9 +447,9 @@ Partial Module mainRead
             r2 = all_length / 2
             Dim three As New clsThreePoint
             Dim set3 As threePntData = three.cir_3Point(outElement(f_Point).sx, outElement(f_Point).sy, pntInf(n).x, pntInf(n).y, outElement(s_Point - 1).ex, outElement(s_Point - 1).ey)
-            ' Both branches store a fitted arc. When this bulge test is not positive, start and
-            ' end are swapped so sx,sy holds the run's last end point.
-            If outElement(q).bu > 0 Then
+            ' Both branches store a fitted arc. When the run's first bulge is not positive, start
+            ' and end are swapped so sx,sy holds the run's last end point.
+            If outElement(f_Point).bu > 0 Then
                 collElement(collCnt).fi = 2
                 collElement(collCnt).la = outElement(f_Point).la
                 collElement(collCnt).va = 0

@@ -42,10 +42,11 @@ Partial Module mainRead
                     If cathLine = "VERTEX" Then
                         Do
                             readInfo2 = readVertex(fileNo)
+                            If readInfo2.bf = True Then smorthing_check = readInfo2.bf
                             If readInfo2.ef = False Then
                                 readInfo2 = readVertex(fileNo)
-                                ' A vertex carrying a bulge turns smoothing off for this and all
-                                ' later polylines.
+                                ' A vertex carrying a bulge, read by either call, turns smoothing
+                                ' off for this and all later polylines.
                                 If readInfo2.bf = True Then smorthing_check = readInfo2.bf
                             End If
                             ' This path exits, so the block below runs only when smoothing is off.
@@ -76,12 +77,12 @@ Partial Module mainRead
                                 polyInfo.cl = False
                                 Exit Sub
                             End If
-                        Loop Until EOF(1) = True
+                        Loop Until EOF(fileNo) = True
                     End If
                 Else
                     cathLine = LineInput(fileNo)
                 End If
-            Loop Until EOF(1) = True
+            Loop Until EOF(fileNo) = True
         End Sub
 
         Public Function readPolyline_new(ByVal filecol As Integer) As Integer
@@ -128,6 +129,7 @@ Partial Module mainRead
                             ' readVertex takes the index by value, so the returned lc is what
                             ' advances the caller.
                             col = readInfo2.lc
+                            If readInfo2.bf = True Then smorthing_check = readInfo2.bf
                             If readInfo2.ef = False Then
                                 readInfo2 = readVertex(col)
                                 col = readInfo2.lc
@@ -351,10 +353,10 @@ Partial Module mainRead
                     cnt = cnt + 1
                     If cnt > 3000 Then MsgBox("出力要素の数が予定数を越えました。", , "フローエラー(コード003)　DXF EDIT") : End
                 Next es
-                ' A closing segment from the last vertex back to the first is added only when both
-                ' X and Y differ. Its bulges and the facing bulges of the first and previous
-                ' segments are taken from circles that wrap across the join.
-                If polyInfo.cl = True And polyElement(0).X <> polyElement(vercnt - 1).X And polyInfo.cl = True And polyElement(0).Y <> polyElement(vercnt - 1).Y Then
+                ' A closing segment from the last vertex back to the first is added when X or Y
+                ' differ. Its bulges and the facing bulges of the first and previous segments are
+                ' taken from circles that wrap across the join.
+                If polyInfo.cl = True And (polyElement(0).X <> polyElement(vercnt - 1).X Or polyElement(0).Y <> polyElement(vercnt - 1).Y) Then
                     newElement(cnt).sx = polyElement(vercnt - 1).X
                     newElement(cnt).sy = polyElement(vercnt - 1).Y
                     newElement(cnt).ex = polyElement(0).X
@@ -374,13 +376,13 @@ Partial Module mainRead
                     circleInfo2 = clsCircle.cir_3Point(polyElement(vercnt - 2).X, polyElement(vercnt - 2).Y, polyElement(0).X, polyElement(0).Y, polyElement(1).X, polyElement(1).Y)
                     newElement(0).fbu = circleInfo2.bu * newElement(0).lo / (newElement(0).lo + newElement(cnt - 1).lo)
                     leng2 = clsCalc.LenghtL(polyElement(0).X, polyElement(0).Y, polyElement(1).X, polyElement(1).Y)
-                    newElement(cnt - 1).bbu = circleInfo2.bu * newElement(0).lo / (newElement(cnt - 1).lo + newElement(0).lo)
+                    newElement(cnt - 1).bbu = circleInfo2.bu * newElement(cnt - 1).lo / (newElement(cnt - 1).lo + newElement(0).lo)
 
                 ElseIf polyInfo.cl = False And polyElement(0).X = polyElement(vercnt - 1).X And polyInfo.cl = False And polyElement(0).Y = polyElement(vercnt - 1).Y Then
                     circleInfo2 = clsCircle.cir_3Point(polyElement(vercnt - 2).X, polyElement(vercnt - 2).Y, polyElement(0).X, polyElement(0).Y, polyElement(1).X, polyElement(1).Y)
                     newElement(0).fbu = circleInfo2.bu * newElement(0).lo / (newElement(0).lo + newElement(cnt - 1).lo)
                     leng2 = clsCalc.LenghtL(polyElement(0).X, polyElement(0).Y, polyElement(1).X, polyElement(1).Y)
-                    newElement(cnt - 1).bbu = circleInfo2.bu * newElement(0).lo / (newElement(cnt - 1).lo + newElement(0).lo)
+                    newElement(cnt - 1).bbu = circleInfo2.bu * newElement(cnt - 1).lo / (newElement(cnt - 1).lo + newElement(0).lo)
 
                 Else
                     ' An open polyline's end segments have only one neighbour each. Doubling the
@@ -498,10 +500,10 @@ Partial Module mainRead
                                 ' 0 on each call and returns to 0 after every merge.
                                 leg = newRadius / kazu * cot
                                 If transElement(First).bu > 0 Then
-                                    Gousei(First, SecondST, leg)
+                                    Gousei(First, SecondST + 1, leg)
                                     cnt3 = SecondST : kazu = 0
                                 Else
-                                    Gousei(First, SecondST, leg)
+                                    Gousei(First, SecondST + 1, leg)
                                     cnt3 = SecondST : kazu = 0
                                 End If
                                 Exit Sub

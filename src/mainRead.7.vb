@@ -78,14 +78,14 @@ Partial Module mainRead
 
                                 If transElement(i).bu > 0.0 Then
 
-                                    Gousei(i, j, rock)
+                                    Gousei(i, j + 1, rock)
 
                                     nS = j
                                     Ci = 0
 
                                 Else
 
-                                    Gousei(i, j, rock)
+                                    Gousei(i, j + 1, rock)
 
                                     nS = j
                                     Ci = 0
@@ -260,7 +260,7 @@ Partial Module mainRead
                     If pLen > tanC(i).Le Then
 
 
-                        brg = (brg = tanC(i).Le)
+                        brg = tanC(i).Le
                         Thrmin = i
 
                     Else
@@ -420,7 +420,7 @@ Partial Module mainRead
                     If pLen > tanC(i).Le Then
 
 
-                        brg = (brg = tanC(i).Le)
+                        brg = tanC(i).Le
                         Thrmin = i
 
                     Else
@@ -431,7 +431,7 @@ Partial Module mainRead
 
                 avrR = Sum / 2                              '平均半径
 
-                TCP.cir_3Point(tanC(0).x, tanC(0).y, tanC(Thrmin).x, tanC(Thrmin).y, tanC(5).x, tanC(5).y)
+                TCir = TCP.cir_3Point(tanC(0).x, tanC(0).y, tanC(Thrmin).x, tanC(Thrmin).y, tanC(5).x, tanC(5).y)
 
                 outElement(0).Fi = 1                      '種類
                 outElement(0).La = outElement(0).La '属性
@@ -452,7 +452,7 @@ Partial Module mainRead
                 outElement(0).Ci = TCir.Ra * 2 * pi * (TCir.ea - TCir.sa) / (2 * pi)                           '周長
 
                 Dim wrData As pointData
-                CalX.getmidPoint(TCir.Cx, TCir.Cy, TCir.Ra, TCir.sa * 180 / pi, TCir.ea * 180 / pi)
+                wrData = CalX.getmidPoint(TCir.Cx, TCir.Cy, TCir.Ra, TCir.sa, TCir.ea)
 
                 outElement(0).mx = wrData.X
                 outElement(0).my = wrData.Y
@@ -482,16 +482,15 @@ Partial Module mainRead
 
             Dim midpoint As pointData      '中点作成
 
-            ' Nc is a Short, so outCnt - 1 must stay within 32767. collElement must hold at least
-            ' outCnt entries, because the test reads it at Nc.
+            ' Nc is a Short, so outCnt - 1 must stay within 32767.
             For Nc = 0 To outCnt - 1
 
-                ' If the radius in collElement reaches convInfo.li, or the element is of kind 1,
-                ' only the end points are kept. Centre, angles, radius and bulge are zeroed, and
+                ' If the radius reaches convInfo.li, or the element is of kind 1, it is kept as a
+                ' line with its end points only. Centre, angles, radius and bulge are zeroed, and
                 ' length and angle come from those end points.
-                If convInfo.li <= collElement(Nc).Ra Or outElement(Nc).Fi = 1 Then                         '外心を求めた後問題がある('Ra')
+                If convInfo.li <= outElement(Nc).Ra Or outElement(Nc).Fi = 1 Then                         '外心を求めた後問題がある('Ra')
 
-                    dxfElem(ec).Fi = outElement(Nc).Fi                    '種類
+                    dxfElem(ec).Fi = 1                    '種類
                     dxfElem(ec).La = outElement(Nc).La      '属性
                     dxfElem(ec).Va = outElement(Nc).La   '属性２名
                     dxfElem(ec).Co = outElement(Nc).Co      '頂点連結のための
@@ -618,11 +617,9 @@ Partial Module mainRead
 
             For Nc = 0 To cnt - 1
 
-                ' The test reads collElement and outElement at Nc, so both need at least cnt
-                ' entries even though the copied data comes from transElement.
-                If convInfo.li <= collElement(Nc).Ra Or outElement(Nc).Fi = 1 Then                         '外心を求めた後問題がある('Ra')
+                If convInfo.li <= transElement(Nc).Ra Or transElement(Nc).Fi = 1 Then                         '外心を求めた後問題がある('Ra')
 
-                    dxfElem(ec).Fi = transElement(Nc).Fi                    '種類
+                    dxfElem(ec).Fi = 1                    '種類
                     dxfElem(ec).La = transElement(Nc).La      '属性
                     dxfElem(ec).Va = transElement(Nc).La   '属性２名
                     dxfElem(ec).Co = transElement(Nc).Co      '頂点連結のための

@@ -141,17 +141,20 @@ Public Class DxfTests
     <Test>
     Public Sub Polyline_BulgeModeGivesLinesAndArcs()
         SetSmorthing("False")
-        Dim fname As String = WriteDxf("bulge.dxf", Polyline(True, "10,10", "110,10,1", "110,60", "10,60"))
+        Dim fname As String = WriteDxf("bulge.dxf", Polyline(True, "10,10", "110,10,1", "110,60", "10,60"), _
+                                       Polyline(False, "0,100,0.001", "100,100"))
 
         Dim result As readData = New clsMainRead().readDxf_new(fname)
 
+        '半径が1000以上になる円弧は直線にする
         CollectionAssert.AreEqual(New String() { _
             "1 s(10,10) e(110,10) c(0,0) r0 a0..0", _
-            "2 s(0,0) e(0,0) c(110,35) r25 a-1.571..1.571", _
+            "2 s(110,10) e(110,60) c(110,35) r25 a-1.571..1.571", _
             "1 s(110,60) e(10,60) c(0,0) r0 a0..0", _
-            "1 s(10,10) e(10,60) c(0,0) r0 a0..0"}, Elements())
-        Assert.AreEqual(250 + 25 * Math.PI, result.ll, 0.001)
-        StringAssert.StartsWith("noelmP" & vbCrLf & "100-1" & vbTab & "2,50-1" & vbTab & "1" & vbCrLf & "25-1" & vbTab & "1" & vbCrLf, result.co)
+            "1 s(10,10) e(10,60) c(0,0) r0 a0..0", _
+            "1 s(0,100) e(100,100) c(0,0) r0 a0..0"}, Elements())
+        Assert.AreEqual(350 + 25 * Math.PI, result.ll, 0.001)
+        StringAssert.StartsWith("noelmP" & vbCrLf & "100-1" & vbTab & "3,50-1" & vbTab & "1" & vbCrLf & "25-1" & vbTab & "1" & vbCrLf, result.co)
     End Sub
 
     <Test>
@@ -168,6 +171,44 @@ Public Class DxfTests
 
         CollectionAssert.AreEqual(New String() {"2 s(70,50) e(50,70) c(50,50) r20 a0..1.571"}, Elements())
         Assert.AreEqual(10 * Math.PI, result.ll, 0.001)
+
+        '最後の頂点だけ円から外れる：円弧は90°で終わり、最後の要素は一度だけ
+        vertices.Add("39.5,68.186533")
+        Call New clsMainRead().readDxf_new(WriteDxf("smooth2.dxf", Polyline(False, vertices.ToArray())))
+        Dim fitted As String() = Elements()
+        Assert.AreEqual(2, fitted.Length)
+        Assert.AreEqual("2 s(70,50) e(50,70) c(50,50) r20 a0..1.571", fitted(0))
+        StringAssert.StartsWith("2 s(50,70) e(39.5,68.187) ", fitted(1))
+
+        '最初の頂点にバルジがあればバルジで変換する
+        Call New clsMainRead().readDxf_new(WriteDxf("bulge.dxf", Polyline(False, "0,0,1", "10,0", "10,10")))
+        CollectionAssert.AreEqual(New String() {"2 s(0,0) e(10,0) c(5,0) r5 a-3.142..0", "1 s(10,0) e(10,10) c(0,0) r0 a0..0"}, Elements())
+    End Sub
+
+    <Test>
+    Public Sub Polyline_SmoothingClosesTheLoop()
+        SetSmorthing("True")
+        Dim rectangle As String() = { _
+            "2 s(0,0) e(100,0) c(50,20.833) r54.167 a3.536..5.888", _
+            "2 s(100,0) e(100,50) c(66.667,25) r41.667 a-0.644..0.644", _
+            "2 s(100,50) e(0,50) c(50,29.167) r54.167 a0.395..2.747", _
+            "2 s(0,50) e(0,0) c(33.333,25) r41.667 a2.498..3.785"}
+
+        '閉じた長方形は、最初の頂点を繰り返しても同じ4辺
+        Call New clsMainRead().readDxf_new(WriteDxf("rect.dxf", Polyline(True, "0,0", "100,0", "100,50", "0,50")))
+        CollectionAssert.AreEqual(rectangle, Elements())
+        Call New clsMainRead().readDxf_new(WriteDxf("rect5.dxf", Polyline(True, "0,0", "100,0", "100,50", "0,50", "0,0")))
+        CollectionAssert.AreEqual(rectangle, Elements())
+
+        '最初と最後の円弧をつなぐ円は、つなぎ目の長さの中央に最も近い点を通る
+        Dim vertices As New List(Of String)
+        For deg As Integer = 0 To 300 Step 30
+            vertices.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:0.######},{1:0.######}", _
+                                       50 + 20 * Math.Cos(deg * Math.PI / 180), 50 + 20 * Math.Sin(deg * Math.PI / 180)))
+        Next
+        vertices.Add("69.052559,39")
+        Call New clsMainRead().readDxf_new(WriteDxf("loop.dxf", Polyline(True, vertices.ToArray())))
+        Assert.AreEqual("2 s(69.053,39) e(50,30) c(51.841,50.77) r20.851 a-0.6..4.624", Elements()(0))
     End Sub
 
     <Test>
