@@ -53,6 +53,10 @@ Public Class pop3Mail
         ' reply) lacks its CRLF, or while a multi-line reply lacks the closing CRLF "." CRLF line.
         Do
             resSize = stream.Read(buf, 0, buf.Length)
+            ' 0 bytes means the server closed the connection before the reply was complete.
+            If resSize = 0 Then
+                Throw New ApplicationException("Connection closed")
+            End If
             ms.Write(buf, 0, resSize)
 
             data = enc.GetString(ms.ToArray())

@@ -147,12 +147,11 @@ ByVal smtpAuth As String, ByVal userName As String, ByVal passStr As String) As 
     Public Sub Send(ByVal mail As SmtpMailMessage)
         'SMTPサーバーに接続
         Dim cSMTPServer As New System.Net.Sockets.TcpClient()
-        ' Connect comes before the Try, so a connection failure goes straight to the caller
-        ' without reaching the Finally.
-        cSMTPServer.Connect(Me.SmtpServer, Me.SmtpPort)
-        Me._stream = cSMTPServer.GetStream()
 
         Try
+            cSMTPServer.Connect(Me.SmtpServer, Me.SmtpPort)
+            Me._stream = cSMTPServer.GetStream()
+
             'minally挨拶
             Me.ReceiveData()
             ' The server's greeting must carry code 220, or the session is abandoned.
@@ -163,9 +162,7 @@ ByVal smtpAuth As String, ByVal userName As String, ByVal passStr As String) As 
             '(3)クライアントEHLOコマンドを送信
             Me.SendData("EHLO " & System.Net.Dns.GetHostName() & vbCrLf)
             Me.ReceiveData()
-            ' A 501 reply is let through as well as 250, so the session goes on to AUTH or MAIL
-            ' FROM after either one.
-            If (Not Me._recMsg.StartsWith("501") And Not Me._recMsg.StartsWith("250")) Then
+            If (Not Me._recMsg.StartsWith("250")) Then
                 Throw New System.ApplicationException(Me._recMsg)
             End If
 
@@ -203,14 +200,18 @@ ByVal smtpAuth As String, ByVal userName As String, ByVal passStr As String) As 
             data = data + "MIME-Version: 1.0" + vbCrLf
             data = data + "Content-Transfer-Encoding: 7bit" + vbCrLf
             data = data + "Content-Type: text/plain; charset=ISO-2022-JP" + vbCrLf
-            ' A body line holding only "." is doubled to "..", so the server does not read it as
-            ' the end of the data. The added CRLF makes the terminator start on its own line.
-            data = data + vbCrLf + mail.Body.Replace(vbCrLf & "." & vbCrLf, vbCrLf & ".." & vbCrLf) + vbCrLf
+            ' Every body line starting with "." gets one more ".", so the server neither reads a
+            ' lone "." as the end of the data nor strips a leading dot. The added CRLF makes the
+            ' terminator start on its own line.
+            data = data + (vbCrLf + mail.Body).Replace(vbCrLf & ".", vbCrLf & "..") + vbCrLf
             ' The lone "." line ends the DATA section.
             data = data + "." + vbCrLf
             Me.SendData(data)
-            ' This reply is read so that the stream stays in step before QUIT.
+            ' The server accepts the mail only with code 250.
             Me.ReceiveData()
+            If (Not Me._recMsg.StartsWith("250")) Then
+                Throw New System.ApplicationException(Me._recMsg)
+            End If
             '(8)クライアントQUITコマンドを送信
             Me.SendData("QUIT" & vbCrLf)
             Me.ReceiveData()
@@ -240,6 +241,10 @@ ByVal smtpAuth As String, ByVal userName As String, ByVal passStr As String) As 
         ' starts with the first line's code.
         Do
             resSize = Me._stream.Read(buf, 0, buf.Length)
+            ' 0 bytes means the server closed the connection before the reply was complete.
+            If resSize = 0 Then
+                Throw New System.ApplicationException("サーバーとの接続が切れました。")
+            End If
             ms.Write(buf, 0, resSize)
             str = enc.GetString(ms.ToArray())
             '行の終了子"\r\n"が見つかるか調べる

@@ -1,4 +1,4 @@
-# Test SMTP server: aiosmtpd with AUTH for one user, delivering into a Maildir.
+# Test SMTP server: aiosmtpd with AUTH for one user, delivering into a Maildir; mails over 64 KiB are refused.
 # Usage: smtpd.py PORT MAILDIR USER PASSWORD
 import sys, time
 from aiosmtpd.controller import Controller
@@ -12,7 +12,7 @@ def check(server, session, envelope, mechanism, data):
     return AuthResult(success=ok, handled=False)
 
 controller = Controller(Mailbox(maildir), hostname="127.0.0.1", port=port,
-                        authenticator=check, auth_require_tls=False)
+                        authenticator=check, auth_require_tls=False, data_size_limit=65536)
 controller.start()
 while True:
     time.sleep(3600)
