@@ -91,9 +91,10 @@ Partial Module mainRead
 
             ' Every branch below follows one rule. A positive bulge (vecString 0) takes the centre
             ' on the left of the direction from start to end, and any other bulge takes it on the
-            ' right; a bulge over 1 is turned to the other side after the branches. Only candidate 4,5 is tested, and 6,7 is taken when that test fails. Here
-            ' start is left of end, so left means above the chord line. When start and end
-            ' coincide no branch matches and the centre stays at (0,0).
+            ' right; a bulge over 1 is turned to the other side after the branches. Only candidate
+            ' 4,5 is tested, and 6,7 is taken when that test fails. Here start is left of end, so
+            ' left means above the chord line. When start and end coincide no branch matches and
+            ' the centre stays at (0,0).
             If stpointX < enpointX And stpointY <> enpointY Then
                 Select Case vecString
                     Case 0
@@ -405,8 +406,8 @@ Partial Module mainRead
 
             DnW1 = indStr
             DStr = Split(indStr, "E")
-            ' DNum(0) is measured before the decimal point is removed, so the zero counts below
-            ' include it. The sign is taken off it below, together with the sign itself.
+            ' DNum(0) is measured before the sign and the decimal point are removed. The sign is
+            ' taken off it below, so the zero counts include only the point.
             DNum(0) = Len(DStr(0))
             DNum(1) = Len(DStr(1))
 
