@@ -273,15 +273,17 @@ Public Class DxfTests
         Assert.AreEqual("12.000000", fo.numberTrim("12"))
         Assert.AreEqual("0.250000", fo.numberTrim(".25"))
         Assert.AreEqual("123.456789", fo.numberTrim("1.2345678912E+02"))
+        Dim conv As New clsDxfConv
+        Assert.AreEqual("-1500", conv.indConv(conv.addConv("-1500")))
+        Assert.AreEqual("0", conv.addConv("0"))
+
+        '32767行を超えるファイルの行数、20文字までのレイヤ名
         Dim many As String = Path.Combine(work, "many.dxf")
         File.WriteAllLines(many, Enumerable.Repeat("  0", 40000).ToArray())
         Assert.AreEqual(40000, New clsMainRead().getFileLines(many))
         Dim elm As drawData
         elm.setdrawData("la", VariantType.Integer)
         Assert.AreEqual(LSet("3", 20), elm.la)
-        Dim conv As New clsDxfConv
-        Assert.AreEqual("-1500", conv.indConv(conv.addConv("-1500")))
-        Assert.AreEqual("0", conv.addConv("0"))
 
         '読取り専用や隠し属性のあるフォルダもフォルダとして扱う
         Dim hidden As String = Path.Combine(work, ".dxf")
