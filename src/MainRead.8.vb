@@ -183,8 +183,6 @@ Partial Module mainRead
             Select Case lRet
                 Case 0
                     makeUniform = outStr + ".00000000"
-                Case 1
-                    makeUniform = "0" + outStr
                 Case Else
                     Select Case EPos
                         Case 1

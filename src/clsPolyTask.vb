@@ -396,7 +396,6 @@ Partial Module mainRead
         End Sub
 
         Private Sub Gousei2(ByVal f_Point As Integer, ByVal s_Point As Integer, ByVal r As Double)       'f_Point 開始点　s_Point=終了点　
-            Dim q As Integer
             ' Indices run to 1000 at three per piece, so a run may hold at most 333 pieces.
             Dim pntInf(1000) As pointInfo
             Dim all_length As Double = 0, acc_length As Double
