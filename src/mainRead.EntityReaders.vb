@@ -168,18 +168,18 @@ Partial Module mainRead
             ' An end angle of exactly 0 is taken as a full turn. So 90 to 0 degrees becomes 1.5708
             ' to 6.2832.
             If dxfElem(ec).ea = 0 Then
-                dxfElem(ec).ea = 6.283185307178
+                dxfElem(ec).ea = pi * 2
             End If
 
             ' When both angles are negative and sa < ea, both are shifted up a turn. Otherwise
             ' only ea is shifted, so that ea ends up past sa.
             If dxfElem(ec).sa < 0 And dxfElem(ec).ea < 0 Then
                 If dxfElem(ec).sa < dxfElem(ec).ea Then
-                    dxfElem(ec).sa = dxfElem(ec).sa + 6.283185307178
-                    dxfElem(ec).ea = dxfElem(ec).ea + 6.283185307178
+                    dxfElem(ec).sa = dxfElem(ec).sa + pi * 2
+                    dxfElem(ec).ea = dxfElem(ec).ea + pi * 2
                 Else
                     dxfElem(ec).sa = dxfElem(ec).sa
-                    dxfElem(ec).ea = dxfElem(ec).ea + 6.283185307178
+                    dxfElem(ec).ea = dxfElem(ec).ea + pi * 2
                 End If
             End If
             If dxfElem(ec).sa >= 0 And dxfElem(ec).ea > 0 Then
@@ -187,15 +187,15 @@ Partial Module mainRead
                 ' 300 to 60 degrees (5.236 to 1.047) becomes -1.047 to 1.047, so the arc crosses
                 ' 0.
                 If dxfElem(ec).sa > dxfElem(ec).ea Then
-                    dxfElem(ec).sa = dxfElem(ec).sa - 6.283185307178
+                    dxfElem(ec).sa = dxfElem(ec).sa - pi * 2
                     dxfElem(ec).ea = dxfElem(ec).ea
                 End If
             End If
             If dxfElem(ec).sa < 0 And dxfElem(ec).ea > 0 Then
                 ' A negative start is shifted up only if it still stays below the end. For
                 ' example, -30 degrees (-0.524) with an end of 350 degrees (6.109) becomes 5.760.
-                If dxfElem(ec).sa + 6.283185307178 < dxfElem(ec).ea Then
-                    dxfElem(ec).sa = dxfElem(ec).sa + 6.283185307178
+                If dxfElem(ec).sa + pi * 2 < dxfElem(ec).ea Then
+                    dxfElem(ec).sa = dxfElem(ec).sa + pi * 2
                     dxfElem(ec).ea = dxfElem(ec).ea
                 Else
                     dxfElem(ec).sa = dxfElem(ec).sa
@@ -206,7 +206,7 @@ Partial Module mainRead
             ' the start.
             If dxfElem(ec).sa >= 0 And dxfElem(ec).ea < 0 Then
                 dxfElem(ec).sa = dxfElem(ec).sa
-                dxfElem(ec).ea = dxfElem(ec).ea + 6.283185307178
+                dxfElem(ec).ea = dxfElem(ec).ea + pi * 2
             End If
 
             dxfElem(ec).sx = zahyouX(dxfElem(ec).sa, dxfElem(ec).ra, dxfElem(ec).cx)

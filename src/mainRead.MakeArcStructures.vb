@@ -10,7 +10,7 @@ Partial Module mainRead
         Private d As Object
 
         ''' <summary>
-        ''' Fills column hndCnt of lastElement with 18 rows of alternating drawing-exchange group
+        ''' Fills column hndCnt of lastElement with 18 rows of alternating DXF group
         ''' codes and values: layer (8), linetype (6), colour (62), centre X and Y (10 and 20),
         ''' radius (40), start and end angles (50 and 51), and a closing "  0" before the next
         ''' entity.

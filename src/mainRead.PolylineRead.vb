@@ -386,7 +386,7 @@ Partial Module mainRead
 
                 Else
                     ' An open polyline's end segments have only one neighbour each. Doubling the
-                    ' one side makes the average at 384 equal that side alone, e.g. fbu 0, bbu 0.3
+                    ' one side makes the average below equal that side alone, e.g. fbu 0, bbu 0.3
                     ' becomes 0.6 and averages back to 0.3.
                     newElement(0).bbu = newElement(0).bbu * 2
                     newElement(cnt - 1).fbu = newElement(cnt - 1).fbu * 2
@@ -439,9 +439,9 @@ Partial Module mainRead
                         transElement(es).le = dat_Line.le
                         transElement(es).an = dat_Line.an
                         transElement(es).bu = newElement(es).bu
-                        ' Sweep as a fraction of 6.283185307178 (one turn in radians) times the
+                        ' Sweep as a fraction of 2 * pi (one turn in radians) times the
                         ' circumference, i.e. ra*(ea-sa). Example: ra=10, sweep 0.5 gives about 5.
-                        transElement(es).ci = dat_Line.ra * pi * 2 * (dat_Line.ea - dat_Line.sa) / 6.283185307178
+                        transElement(es).ci = dat_Line.ra * pi * 2 * (dat_Line.ea - dat_Line.sa) / (2 * pi)
 
                     End If
                     transElement(es).la = "1"
