@@ -14,28 +14,28 @@ Partial Module mainRead
 
             '傾き　        y2=ax2-a(x2) - b2
 
-            Dim vecString As Double '矢印の向き
-            Dim stepoint As Double    '前半の始点
-            Dim fnpoint As Double     '後半の終点
+            Dim vecDirection As Double '矢印の向き
+            Dim bisectorSlope As Double    '垂直二等分線の傾き
+            Dim bisectorIntercept As Double     '垂直二等分線の切片
             Dim a As Double
             Dim y As Double
             Dim b2 As Double
-            Dim fmenpointX As Double
-            Dim fmenpointY As Double
-            Dim rdianAng As Double
+            Dim centpointX As Double
+            Dim centpointY As Double
+            Dim radius As Double
             Dim cacPoint As Double
             Dim threePnt As threePntData
             Dim QuadraticED() As Double     '２次方程式の解の公式
             Dim stpointAng As Double  '始点の角度
             Dim enpointAng As Double  '終点の角度
 
-            ' vecString is 0 for a positive bulge and 1 otherwise. It decides both which side of
+            ' vecDirection is 0 for a positive bulge and 1 otherwise. It decides both which side of
             ' the chord the centre is on and the order of the angles below.
-            vecString = getVector(polyMount)
+            vecDirection = getVector(polyMount)
 
-            rdianAng = getRad(stpointX, stpointY, enpointX, enpointY, polyMount)
+            radius = getRad(stpointX, stpointY, enpointX, enpointY, polyMount)
 
-            threePnt.ra = rdianAng
+            threePnt.ra = radius
 
             ' (cacPoint, y) is the chord midpoint, and the centre lies on the perpendicular
             ' through it. cacPoint is reused later for an angle.
@@ -44,14 +44,14 @@ Partial Module mainRead
 
             If enpointX <> stpointX And enpointY <> stpointY Then
                 ' a and b2 describe the chord line y = a*x + b2, which the centre-side tests below
-                ' use. stepoint (-1/a) and fnpoint are the slope and intercept of the
-                ' perpendicular bisector through the midpoint. Example: start (0,0) and end (2,2)
-                ' give a = 1, b2 = 0 and the bisector y = -x + 2.
+                ' use. bisectorSlope (-1/a) and bisectorIntercept describe the perpendicular
+                ' bisector through the midpoint. Example: start (0,0) and end (2,2) give a = 1,
+                ' b2 = 0 and the bisector y = -x + 2.
                 a = (enpointY - stpointY) / (enpointX - stpointX)
                 b2 = enpointY - (enpointX * a)
 
-                stepoint = -(1 / a)
-                fnpoint = (y + (cacPoint / a))
+                bisectorSlope = -(1 / a)
+                bisectorIntercept = (y + (cacPoint / a))
             End If
 
             ' Slots 4,5 and 6,7 hold the two candidate centres (x, y), one on each side of the
@@ -60,168 +60,168 @@ Partial Module mainRead
 
             If enpointX <> stpointX And enpointY <> stpointY Then
                 ' Substituting the bisector into (x - stpointX)^2 + (y - stpointY)^2 = ra^2 gives
-                ' (1 + m^2)x^2 + (2dm - 2sx)x + (sx^2 + d^2 - ra^2) = 0, where m = stepoint and d
-                ' = fnpoint - stpointY. Slots 1 to 3 are those coefficients. For the (0,0)-(2,2)
-                ' example with bulge 1, ra = √2 and the equation is 2x^2 - 4x + 2 = 0. Its
-                ' discriminant is zero, so both candidates are the midpoint (1,1).
-                QuadraticED(0) = fnpoint - stpointY
-                QuadraticED(1) = 1 + Math.Pow(stepoint, 2)
-                QuadraticED(2) = (2 * QuadraticED(0) * stepoint) - 2 * stpointX
-                QuadraticED(3) = Math.Pow(stpointX, 2) + Math.Pow(QuadraticED(0), 2) - Math.Pow(rdianAng, 2)
+                ' (1 + m^2)x^2 + (2dm - 2sx)x + (sx^2 + d^2 - ra^2) = 0, where m = bisectorSlope
+                ' and d = bisectorIntercept - stpointY. Slots 1 to 3 are those coefficients. For
+                ' the (0,0)-(2,2) example with bulge 1, ra = √2 and the equation is 2x^2 - 4x + 2 = 0.
+                ' Its discriminant is zero, so both candidates are the midpoint (1,1).
+                QuadraticED(0) = bisectorIntercept - stpointY
+                QuadraticED(1) = 1 + Math.Pow(bisectorSlope, 2)
+                QuadraticED(2) = (2 * QuadraticED(0) * bisectorSlope) - 2 * stpointX
+                QuadraticED(3) = Math.Pow(stpointX, 2) + Math.Pow(QuadraticED(0), 2) - Math.Pow(radius, 2)
                 QuadraticED(4) = (-QuadraticED(2) + Math.Sqrt(Math.Pow(QuadraticED(2), 2) - 4 * QuadraticED(1) * QuadraticED(3))) / (2 * QuadraticED(1))
-                QuadraticED(5) = stepoint * QuadraticED(4) + fnpoint
+                QuadraticED(5) = bisectorSlope * QuadraticED(4) + bisectorIntercept
                 QuadraticED(6) = (-QuadraticED(2) - Math.Sqrt(Math.Pow(QuadraticED(2), 2) - 4 * QuadraticED(1) * QuadraticED(3))) / (2 * QuadraticED(1))
-                QuadraticED(7) = stepoint * QuadraticED(6) + fnpoint
+                QuadraticED(7) = bisectorSlope * QuadraticED(6) + bisectorIntercept
             ElseIf enpointX = stpointX Then
                 ' A vertical chord has the horizontal bisector y = midpoint y, so only x is
                 ' solved, with a leading coefficient of 1.
-                QuadraticED(0) = Math.Pow(stpointX, 2) + Math.Pow(y - stpointY, 2) - Math.Pow(rdianAng, 2)
+                QuadraticED(0) = Math.Pow(stpointX, 2) + Math.Pow(y - stpointY, 2) - Math.Pow(radius, 2)
                 QuadraticED(4) = ((2 * stpointX) + Math.Sqrt(Math.Pow(2 * stpointX, 2) - 4 * QuadraticED(0))) / 2
                 QuadraticED(5) = y
                 QuadraticED(6) = ((2 * stpointX) - Math.Sqrt(Math.Pow(2 * stpointX, 2) - 4 * QuadraticED(0))) / 2
                 QuadraticED(7) = y
             ElseIf enpointY = stpointY Then
                 ' A horizontal chord has the bisector x = cacPoint, so only y is solved.
-                QuadraticED(0) = Math.Pow(stpointY, 2) + Math.Pow(cacPoint - stpointX, 2) - Math.Pow(rdianAng, 2)
+                QuadraticED(0) = Math.Pow(stpointY, 2) + Math.Pow(cacPoint - stpointX, 2) - Math.Pow(radius, 2)
                 QuadraticED(4) = cacPoint
                 QuadraticED(5) = ((2 * stpointY) + Math.Sqrt(Math.Pow(2 * stpointY, 2) - 4 * QuadraticED(0))) / 2
                 QuadraticED(6) = cacPoint
                 QuadraticED(7) = ((2 * stpointY) - Math.Sqrt(Math.Pow(2 * stpointY, 2) - 4 * QuadraticED(0))) / 2
             End If
 
-            ' Every branch below follows one rule. A positive bulge (vecString 0) takes the centre
+            ' Every branch below follows one rule. A positive bulge (vecDirection 0) takes the centre
             ' on the left of the direction from start to end, and any other bulge takes it on the
             ' right; a bulge over 1 is turned to the other side after the branches. Only candidate
             ' 4,5 is tested, and 6,7 is taken when that test fails. Here start is left of end, so
             ' left means above the chord line. When start and end coincide no branch matches and
             ' the centre stays at (0,0).
             If stpointX < enpointX And stpointY <> enpointY Then
-                Select Case vecString
+                Select Case vecDirection
                     Case 0
                         If QuadraticED(5) > a * QuadraticED(4) + b2 Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                     Case 1
                         If QuadraticED(5) < a * QuadraticED(4) + b2 Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                 End Select
 
 
             ElseIf stpointX = enpointX And stpointY < enpointY Then
                 ' For a vertical chord going up, left of travel is smaller x.
-                Select Case vecString
+                Select Case vecDirection
                     Case 0
                         If QuadraticED(4) < stpointX Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                     Case 1
                         If QuadraticED(4) > stpointX Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                 End Select
 
 
             ElseIf stpointX > enpointX And stpointY <> enpointY Then
                 ' Going right to left, left of travel is below the chord line.
-                Select Case vecString
+                Select Case vecDirection
                     Case 0
                         If QuadraticED(5) < a * QuadraticED(4) + b2 Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                     Case 1
                         If QuadraticED(5) > a * QuadraticED(4) + b2 Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                 End Select
 
 
             ElseIf stpointX > enpointX And stpointY = enpointY Then
                 ' For a horizontal chord going right to left, left is below stpointY.
-                Select Case vecString
+                Select Case vecDirection
                     Case 0
                         If QuadraticED(5) < stpointY Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                     Case 1
                         If QuadraticED(5) > stpointY Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                 End Select
 
 
             ElseIf stpointX = enpointX And stpointY > enpointY Then
                 ' For a vertical chord going down, left is larger x.
-                Select Case vecString
+                Select Case vecDirection
                     Case 0
                         If QuadraticED(4) > stpointX Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                     Case 1
                         If QuadraticED(4) < stpointX Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                 End Select
 
 
             ElseIf stpointX < enpointX And stpointY = enpointY Then
                 ' For a horizontal chord going left to right, left is above stpointY.
-                Select Case vecString
+                Select Case vecDirection
                     Case 0
                         If QuadraticED(5) > stpointY Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                     Case 1
                         If QuadraticED(5) < stpointY Then
-                            fmenpointX = QuadraticED(4)
-                            fmenpointY = QuadraticED(5)
+                            centpointX = QuadraticED(4)
+                            centpointY = QuadraticED(5)
                         Else
-                            fmenpointX = QuadraticED(6)
-                            fmenpointY = QuadraticED(7)
+                            centpointX = QuadraticED(6)
+                            centpointY = QuadraticED(7)
                         End If
                 End Select
             End If
@@ -229,23 +229,23 @@ Partial Module mainRead
             ' A bulge over 1 is an arc larger than a semicircle, whose centre lies on the other side
             ' of the chord: the other candidate, mirrored through the chord midpoint.
             If Math.Abs(polyMount) > 1 Then
-                fmenpointX = 2 * cacPoint - fmenpointX
-                fmenpointY = 2 * y - fmenpointY
+                centpointX = 2 * cacPoint - centpointX
+                centpointY = 2 * y - centpointY
             End If
 
-            threePnt.cx = fmenpointX
-            threePnt.cy = fmenpointY
+            threePnt.cx = centpointX
+            threePnt.cy = centpointY
 
             ' Both angles are in radians in [0, 2π), measured at the chosen centre.
-            stpointAng = getpointAngle(fmenpointX, fmenpointY, stpointX, stpointY)
-            enpointAng = getpointAngle(fmenpointX, fmenpointY, enpointX, enpointY)
+            stpointAng = getpointAngle(centpointX, centpointY, stpointX, stpointY)
+            enpointAng = getpointAngle(centpointX, centpointY, enpointX, enpointY)
 
             ' After this block sa <= ea and the arc runs counterclockwise from sa to ea. sa may be
             ' negative, so ea - sa never wraps. Example: with a positive bulge, a start angle of
             ' 5π/3 and an end angle of π/3 give sa = -π/3 and ea = π/3. With a zero or negative
             ' bulge the endpoints swap roles, so the arc runs counterclockwise from the end point
             ' to the start point.
-            Select Case vecString
+            Select Case vecDirection
                 Case 0
                     ' Two zero angles are written as a full turn from 0 to 2π.
                     If stpointAng = 0 And enpointAng = 0 Then
