@@ -3,12 +3,9 @@ Partial Module mainRead
     Partial Public Class clsPolyTask
 
         Private Sub addElm()
-            Dim clc As New clsDxfConv
             Dim clCmn As New clsCommonCalc
-            Dim minusTick As Int16
 
-            minusTick = outCnt - 1
-            For i As Int16 = 0 To minusTick
+            For i As Int16 = 0 To outCnt - 1
                 ' Elements whose radius is at least convInfo.li, and all lines, are written as lines,
                 ' with end points only and no centre, angles, radius or bulge. The same threshold
                 ' sends them through makeLine in stock1.
@@ -229,7 +226,6 @@ Partial Module mainRead
             Dim pntInf(1000) As pointInfo
             Dim all_length As Double = 0, acc_length As Double
             Dim idx As Integer
-            Dim r2 As Double
             For i = f_Point To s_Point - 1
                 all_length += transElement(i).ci
             Next
@@ -276,7 +272,6 @@ Partial Module mainRead
                 End If
             Next
 
-            r2 = all_length / 2
             ' The circle goes through the run's first start, the chosen middle point and the last
             ' end, and the stored arc keeps those two ends as its end points.
             Dim set3 As threePntData = three.cir_3Point(transElement(f_Point).sx, transElement(f_Point).sy, pntInf(n).x, pntInf(n).y, transElement(s_Point - 1).ex, transElement(s_Point - 1).ey)
@@ -309,8 +304,6 @@ Partial Module mainRead
             Dim r As Double, total_length As Double = 0
             Dim f As Integer
             Dim ele As Integer, cnt_elm As Integer, ip As Integer
-            Dim chk_x As Double, chk_y As Double
-            Dim spnt As New clsTwoPoint
             ip = 0
             Do While ip <= outCnt - 1
                 ' The element at cnt-1 is copied unchanged and collection ends there.
@@ -400,7 +393,6 @@ Partial Module mainRead
             Dim pntInf(1000) As pointInfo
             Dim all_length As Double = 0, acc_length As Double
             Dim idx As Integer
-            Dim r2 As Double
             For i = f_Point To s_Point - 1
                 all_length += outElement(i).ci
             Next
@@ -443,7 +435,6 @@ Partial Module mainRead
                 End If
             Next
 
-            r2 = all_length / 2
             Dim three As New clsThreePoint
             Dim set3 As threePntData = three.cir_3Point(outElement(f_Point).sx, outElement(f_Point).sy, pntInf(n).x, pntInf(n).y, outElement(s_Point - 1).ex, outElement(s_Point - 1).ey)
             ' Both branches store a fitted arc. When the run's first bulge is not positive, start

@@ -329,11 +329,9 @@ Partial Module mainRead
         Public Function LenghtARC(ByVal Sikaku As Double, _
                                   ByVal Syukaku As Double, _
                                   ByVal Hankei As Double) As Double
-            Dim por As Double
-            por = Sikaku
             ' sa above ea means the arc passes 0, so a full turn is added to the span. The 2π
             ' factors cancel, leaving radius × angle.
-            If por > Syukaku Then
+            If Sikaku > Syukaku Then
                 LenghtARC = (Hankei * 2 * pi * _
                             (Syukaku - (Sikaku - (2 * pi)))) / _
                             (2 * pi)
@@ -345,11 +343,9 @@ Partial Module mainRead
         End Function
         '------------------------------------------------------------------------
         Public Function Khantei(ByVal Takasa As Double, ByVal Teihen As Double) As Double
-            Dim por As Double
-            por = Teihen
             ' A zero base is a vertical line, so π/2 is returned instead of dividing by zero. The
             ' result is in 0..π/2 whatever the signs; e.g. 1 and -1 give π/4.
-            If por = 0 Then
+            If Teihen = 0 Then
                 Khantei = (pi / 2)
             Else
                 Khantei = Math.Atan(Math.Abs(Takasa / Teihen))
@@ -359,12 +355,11 @@ Partial Module mainRead
         '2点間の角度を求める valAng
         Public Function calcAng(ByVal tyusinX As Single, ByVal tyusinY As Single, _
                                   ByVal sentakuX As Single, ByVal sentakuY As Single) As Single
-            Dim SYT As Single, TEI As Single, ANG As Single, por As Single
+            Dim SYT As Single, TEI As Single, ANG As Single
             SYT = sentakuY - tyusinY
             TEI = sentakuX - tyusinX
-            por = TEI
             ' -1 is never returned, because every dx = 0 case below uses a fixed angle.
-            If por = 0 Then
+            If TEI = 0 Then
                 ANG = -1
             Else
                 ANG = Math.Atan(Math.Abs(SYT / TEI))

@@ -396,7 +396,6 @@ Partial Module mainRead
         ''' </summary>
         Public Function indConv(ByVal indStr As String) As String
             Dim dnW0 As String
-            Dim DnW1 As String
             Dim DNum(2) As Integer
             Dim DStr() As String
 
@@ -404,7 +403,6 @@ Partial Module mainRead
             Dim posNumINT As Integer
             Dim dnwNum As Integer
 
-            DnW1 = indStr
             DStr = Split(indStr, "E")
             ' DNum(0) is measured before the sign and the decimal point are removed. The sign is
             ' taken off it below, so the zero counts include only the point.

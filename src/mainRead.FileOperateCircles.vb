@@ -9,16 +9,12 @@ Partial Module mainRead
             ' Returns the number as text with six decimals: "1.5" gives "1.500000", "12" gives
             ' "12.000000" and ".25" gives "0.250000". Text with exactly six decimals is returned
             ' unchanged.
-            Dim indxE As Integer '指数
-            Dim minusTxt As String
             Dim totalLength As Integer
             Dim decimPointLength As Integer
             Dim lngth As Integer
-            Dim roundedNbr As String
 
             'まず指数を展開する
             If InStr(originNbr, "E") <> 0 Then
-                indxE = InStr(originNbr, "E")
                 ' Text with an exponent is rounded to six decimals. Int floors, so adding 0.5
                 ' rounds halves upward. For example, -1.5E-07 gives -0.15 + 0.5 = 0.35, which
                 ' floors to 0.
@@ -77,7 +73,6 @@ Partial Module mainRead
             Dim fileStr_cut As String
 
             Dim cntr As Integer
-            Dim kk As Object
 
 
             If openMode Then
@@ -120,7 +115,6 @@ Partial Module mainRead
                             Parts = Split(fileStr, "\")
                             fileStr_cut = Parts(0)
                             If UBound(Parts) > 0 Then
-                                kk = UBound(Parts)
                                 For cntr = 1 To UBound(Parts) - 1
                                     fileStr_cut = fileStr_cut & "\" & Parts(cntr)
                                 Next
@@ -148,7 +142,6 @@ Partial Module mainRead
                     ' "\" splits with an empty last part, so "C:\a\" stays "C:\a\".
                     fileStr_cut = Parts(0)
                     If UBound(Parts) > 0 Then
-                        kk = UBound(Parts)
                         For cntr = 1 To UBound(Parts) - 1
                             fileStr_cut = fileStr_cut & "\" & Parts(cntr)
                         Next
@@ -307,9 +300,6 @@ Partial Module mainRead
             Dim endAngl As Double
             Dim bb(15) As Double
             Dim ss As Double
-            Dim cc As Double
-            Dim cntr As Integer
-            Dim cntr2 As Integer
 
             ' er starts True and is set to False on every early exit, so callers must check it
             ' before reading the centre or angles.

@@ -77,7 +77,6 @@ Partial Module mainRead
         ''' </summary>
         Private Function makeUniform(ByVal indStr As Double) As String
 
-            Dim lench As Integer
             Dim EPos As Integer
             Dim lRet As Integer
             Dim aryStr() As String

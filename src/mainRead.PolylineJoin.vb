@@ -10,13 +10,11 @@ Partial Module mainRead
         ''' </summary>
         Private Sub getElement()
 
-            Dim SP As New clsTwoPoint                       '２点を求める関数のインスタンスを生成
             Dim nS As Integer                               'スタート要素番号
             Dim rad As Double
             Dim i As Integer                                '要素番号
             Dim Ci As Integer                               '円弧要素数
             Dim Sum As Double                               '半径加算値
-            Dim midpoint As pointData                       '中点作成
             Dim CalX As New clsCommonCalc                   '求めるための一般関数のインスタンス生成
 
             nS = 0
@@ -159,25 +157,17 @@ Partial Module mainRead
         ''' </summary>
         Private Sub Kukei()
 
-            Dim SP As New clsTwoPoint                       '２点を求める関数のインスタンスを生成
             Dim CalX As New clsCommonCalc                   '求めるための一般関数のインスタンス生成
             Dim TCP As New clsThreePoint                    '外心を求める関数のインスタンスを生成
 
-            Dim resolve As Integer
-            Dim nS As Integer                               '開始とavrの基準にしているデータ
             Dim Sum As Double                               '加算
             Dim brg As Double
-            Dim result As Double
 
             Dim Thrmin As Integer                           '閾値
             Dim rsp As Double                               '開始点と終点距離
-            Dim rBf As Double
-            Dim rdKz As Double
             Dim r As Double
             Dim minCi As Integer
             Dim pLen As Double
-            Dim Ci As Integer                               '円弧要素数
-            Dim avrR As Double                              '平均半径
             Dim th As Double
             Dim TCir As threePntData
 
@@ -269,8 +259,6 @@ Partial Module mainRead
                     End If
                 Next
 
-                avrR = Sum / 2                              '平均半径
-
                 ' Entries 0 and 5 are always the outer end points of the new arc. Only the middle
                 ' point comes from the scan of entries 1 to 4.
                 TCir = TCP.cir_3Point(tanC(0).x, tanC(0).y, tanC(Thrmin).x, tanC(Thrmin).y, tanC(5).x, tanC(5).y)
@@ -298,7 +286,6 @@ Partial Module mainRead
                 outElement(0).Ci = TCir.Ra * 2 * pi * (TCir.ea - TCir.sa) / (2 * pi)                           '周長
 
                 Dim midpoint As pointData                       '中点作成
-                Dim wrData As pointData
                 midpoint = CalX.getmidPoint(TCir.Cx, TCir.Cy, TCir.Ra, TCir.sa, TCir.ea)
 
                 outElement(0).mx = midpoint.X
@@ -322,30 +309,21 @@ Partial Module mainRead
         ''' </summary>
         Private Sub Kukei2()
 
-            Dim SP As New clsTwoPoint                       '２点を求める関数のインスタンスを生成
             Dim CalX As New clsCommonCalc                   '求めるための一般関数のインスタンス生成
             Dim TCP As New clsThreePoint                    '外心を求める関数のインスタンスを生成
 
-            Dim resolve As Integer
-            Dim nS As Integer                               '開始とavrの基準にしているデータ
             Dim Sum As Double                               '加算
             Dim brg As Double
-            Dim result As Double
 
             Dim Thrmin As Integer                           '閾値
             Dim rsp As Double                               '開始点と終点距離
-            Dim rBf As Single
-            Dim rdKz As Double
             Dim r As Double
             Dim minCi As Integer
             Dim pLen As Double
-            Dim Ci As Integer                               '円弧要素数
-            Dim avrR As Double                              '平均半径
             Dim th As Double
             Dim TCir As threePntData
 
             Dim Rthshold As Single
-            Dim Space As Single
 
             If outCnt = 0 Then
 
@@ -355,9 +333,7 @@ Partial Module mainRead
 
             ' Fixed fractions of 0.2 stand in for convInfo.ra. With ra0 = 10, the last radius must
             ' lie between 8 and 12 and the centres must be less than 2 apart.
-            Space = 0.2
             Rthshold = 0.2
-            rBf = 1.0
             rsp = CalX.LenghtL(outElement(0).Cx, outElement(0).Cy, outElement(outCnt - 1).Cx, outElement(outCnt - 1).Cy)
 
             If polyInfo.Cl = False Then
@@ -429,8 +405,6 @@ Partial Module mainRead
                     End If
                 Next
 
-                avrR = Sum / 2                              '平均半径
-
                 TCir = TCP.cir_3Point(tanC(0).x, tanC(0).y, tanC(Thrmin).x, tanC(Thrmin).y, tanC(5).x, tanC(5).y)
 
                 outElement(0).Fi = 1                      '種類
@@ -475,9 +449,7 @@ Partial Module mainRead
             ' Copies outElement into dxfElem starting at the shared counter ec. Each entry also
             ' gets its length, angle or midpoint, and its bounding box.
             Dim Nc As Short
-            Dim Cg As Short
             Dim rc As rectPoint
-            Dim dxfA As New clsDxfConv
             Dim Ca As New clsCommonCalc
 
             Dim midpoint As pointData      '中点作成
@@ -608,9 +580,7 @@ Partial Module mainRead
         Private Sub addElm2()
 
             Dim Nc As Short
-            Dim Cg As Short
             Dim rc As rectPoint
-            Dim dxfA As New clsDxfConv
             Dim Ca As New clsCommonCalc
 
             Dim midpoint As pointData      '中点作成

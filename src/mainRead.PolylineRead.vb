@@ -141,8 +141,6 @@ Partial Module mainRead
                                 '　OBJECT用のユーザー定義
                                 getElement2()
 
-                                Dim clsFile As New clsFileOperate
-
                                 Kukei()
                                 writePolyline()
                                 '重複要素削除
@@ -261,14 +259,14 @@ Partial Module mainRead
         End Function
 
         Private Sub makeElement()
-            Dim es, ec As Integer
+            Dim es As Integer
             Dim clsCircle As New clsThreePoint
 
             Dim clsDxf As New clsDxfConv
             Dim clsCalc As New clsCommonCalc
             Dim circleInfo2 As threePntData
 
-            Dim radius, leng2 As Double
+            Dim leng2 As Double
             Dim dat_Line As threePntData
 
             ' Two vertices give a single straight element at index 0, and cnt is set to 1 to

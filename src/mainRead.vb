@@ -54,10 +54,9 @@ Partial Module mainRead
 
             Dim fileenkodingu As System.Text.Encoding
 
-            Dim fname As String = myfileName
             ' Code page 932 must match the file. Entity names are compared as exact whole lines.
             fileenkodingu = System.Text.Encoding.GetEncoding(932)
-            dxfLines = IO.File.ReadAllLines(fname, fileenkodingu)
+            dxfLines = IO.File.ReadAllLines(myfileName, fileenkodingu)
 
             Dim readDxfline As String
             Dim lcnt As Integer
@@ -138,12 +137,6 @@ Partial Module mainRead
             '-----------テキスト出力処理----------------
 
             '--------------------------------------------------------------------------------
-
-            Dim fileEncoding As System.Text.Encoding
-            Dim fname2 As String
-
-            fname2 = ".\text.txt"
-            fileEncoding = System.Text.Encoding.GetEncoding(932)
 
             Dim arr As Short
 
@@ -442,7 +435,6 @@ Partial Module mainRead
         End Sub
 
         Public Function readPoint_new(ByVal filecol As Integer) As Integer
-            Dim data As Integer
             Dim buf As String
             Dim rectPt As rectPoint
             Dim clcm As New clsCommonCalc
@@ -539,9 +531,7 @@ Partial Module mainRead
 
             ' This returns the index of the line holding group code 0. The caller's Next then
             ' moves on to the following line, which holds the next entity name.
-            data = ec2
-
-            readPoint_new = data
+            readPoint_new = ec2
 
         End Function
 
