@@ -35,9 +35,9 @@ Partial Module mainRead
 
                 For j = i + 1 To cnt - 1
 
-                    If transElement(i).Fi = 2 Then                   '要素が円弧ならば
+                    If transElement(i).fi = 2 Then                   '要素が円弧ならば
 
-                        rad = CalX.LenghtL(transElement(i).Cx, transElement(i).Cy, transElement(j).Cx, transElement(j).Cy)
+                        rad = CalX.LenghtL(transElement(i).cx, transElement(i).cy, transElement(j).cx, transElement(j).cy)
 
                         ' Every candidate is compared with the run's first arc i, not with the
                         ' previous one. With ra = 10, convInfo.ra = 0.1 and convInfo.of = 0.5,
@@ -153,7 +153,7 @@ Partial Module mainRead
 
         ''' <summary>
         ''' Closes a loop by replacing the first and last elements of outElement with one arc
-        ''' through three points. It returns early when outElement is empty or polyInfo.Cl is False.
+        ''' through three points. It returns early when outElement is empty or polyInfo.cl is False.
         ''' </summary>
         Private Sub Kukei()
 
@@ -177,9 +177,9 @@ Partial Module mainRead
 
             End If
 
-            rsp = CalX.LenghtL(outElement(0).Cx, outElement(0).Cy, outElement(outCnt - 1).Cx, outElement(outCnt - 1).Cy)
+            rsp = CalX.LenghtL(outElement(0).cx, outElement(0).cy, outElement(outCnt - 1).cx, outElement(outCnt - 1).cy)
 
-            If polyInfo.Cl = False Then
+            If polyInfo.cl = False Then
 
                 Exit Sub
 
@@ -208,17 +208,17 @@ Partial Module mainRead
                 th = outElement(outCnt - 1).ci / 2       '１分の距離
 
                 r += th * 0.0 '半径
-                tanC(0).Le = System.Math.Abs(r - Sum / 2)
+                tanC(0).le = System.Math.Abs(r - Sum / 2)
                 tanC(0).x = outElement(outCnt - 1).sx
                 tanC(0).y = outElement(outCnt - 1).sy
 
                 r += th * 1.0
-                tanC(1).Le = System.Math.Abs(r - Sum / 2)
+                tanC(1).le = System.Math.Abs(r - Sum / 2)
                 tanC(1).x = outElement(outCnt - 1).mx
                 tanC(1).y = outElement(outCnt - 1).my
 
                 r += th
-                tanC(2).Le = System.Math.Abs(r - Sum / 2)
+                tanC(2).le = System.Math.Abs(r - Sum / 2)
                 tanC(2).x = outElement(outCnt - 1).ex
                 tanC(2).y = outElement(outCnt - 1).ey
 
@@ -228,29 +228,29 @@ Partial Module mainRead
                 ' last element.
                 r = 0.0
                 r += th * 0.0
-                tanC(5).Le = System.Math.Abs(r - Sum / 2)
+                tanC(5).le = System.Math.Abs(r - Sum / 2)
                 tanC(5).x = outElement(0).ex
                 tanC(5).y = outElement(0).ey
 
                 r += th * 1
-                tanC(4).Le = System.Math.Abs(r - Sum / 2)
+                tanC(4).le = System.Math.Abs(r - Sum / 2)
                 tanC(4).x = outElement(0).mx
                 tanC(4).y = outElement(0).my
 
                 r += th * 1
-                tanC(3).Le = System.Math.Abs(r - Sum / 2)
+                tanC(3).le = System.Math.Abs(r - Sum / 2)
                 tanC(3).x = outElement(0).sx
                 tanC(3).y = outElement(0).sy
 
                 minCi = 6
-                brg = tanC(1).Le
+                brg = tanC(1).le
                 Thrmin = 1
                 For i = 1 To minCi - 2
                     pLen = brg
-                    If pLen > tanC(i).Le Then
+                    If pLen > tanC(i).le Then
 
 
-                        brg = tanC(i).Le
+                        brg = tanC(i).le
                         Thrmin = i
 
                     Else
@@ -263,10 +263,10 @@ Partial Module mainRead
                 ' point comes from the scan of entries 1 to 4.
                 TCir = TCP.cir_3Point(tanC(0).x, tanC(0).y, tanC(Thrmin).x, tanC(Thrmin).y, tanC(5).x, tanC(5).y)
 
-                outElement(0).Fi = 2                      '種類
-                outElement(0).La = outElement(0).La '属性
-                outElement(0).Va = 0                      '属性２
-                outElement(0).Co = outElement(0).Co      '頂点連結のための
+                outElement(0).fi = 2                      '種類
+                outElement(0).la = outElement(0).la '属性
+                outElement(0).va = 0                      '属性２
+                outElement(0).co = outElement(0).co      '頂点連結のための
 
                 ' The merged arc starts where the last element starts and ends where the first
                 ' element ends, so it spans the seam of the loop.
@@ -275,18 +275,18 @@ Partial Module mainRead
                 outElement(0).ex = outElement(0).ex                           '終点ｘ座標
                 outElement(0).ey = outElement(0).ey                           '終点ｙ座標
 
-                outElement(0).Cx = TCir.Cx                         '中心x座標
-                outElement(0).Cy = TCir.Cy                        '中心y座標
+                outElement(0).cx = TCir.cx                         '中心x座標
+                outElement(0).cy = TCir.cy                        '中心y座標
                 outElement(0).sa = TCir.sa                        '開始角度
                 outElement(0).ea = TCir.ea           '終点角度
-                outElement(0).Ra = TCir.Ra                           '半径
-                outElement(0).Bu = TCir.bu                        'バルジ
+                outElement(0).ra = TCir.ra                           '半径
+                outElement(0).bu = TCir.bu                        'バルジ
                 ' Arc length is radius times the swept angle in radians, since the factors 2 * pi
-                ' cancel. Ra = 5, sa = 0 and ea = pi / 2 give about 7.854.
-                outElement(0).Ci = TCir.Ra * 2 * pi * (TCir.ea - TCir.sa) / (2 * pi)                           '周長
+                ' cancel. ra = 5, sa = 0 and ea = pi / 2 give about 7.854.
+                outElement(0).ci = TCir.ra * 2 * pi * (TCir.ea - TCir.sa) / (2 * pi)                           '周長
 
                 Dim midpoint As pointData                       '中点作成
-                midpoint = CalX.getmidPoint(TCir.Cx, TCir.Cy, TCir.Ra, TCir.sa, TCir.ea)
+                midpoint = CalX.getmidPoint(TCir.cx, TCir.cy, TCir.ra, TCir.sa, TCir.ea)
 
                 outElement(0).mx = midpoint.X
                 outElement(0).my = midpoint.Y
@@ -305,7 +305,7 @@ Partial Module mainRead
 
         ''' <summary>
         ''' Runs the same loop-closing test as Kukei but with fixed thresholds. It marks
-        ''' outElement(0) with Fi = 1 and stores its angles in degrees.
+        ''' outElement(0) with fi = 1 and stores its angles in degrees.
         ''' </summary>
         Private Sub Kukei2()
 
@@ -334,9 +334,9 @@ Partial Module mainRead
             ' Fixed fractions of 0.2 stand in for convInfo.ra. With ra0 = 10, the last radius must
             ' lie between 8 and 12 and the centres must be less than 2 apart.
             Rthshold = 0.2
-            rsp = CalX.LenghtL(outElement(0).Cx, outElement(0).Cy, outElement(outCnt - 1).Cx, outElement(outCnt - 1).Cy)
+            rsp = CalX.LenghtL(outElement(0).cx, outElement(0).cy, outElement(outCnt - 1).cx, outElement(outCnt - 1).cy)
 
-            If polyInfo.Cl = False Then
+            If polyInfo.cl = False Then
 
                 Exit Sub
 
@@ -356,17 +356,17 @@ Partial Module mainRead
                 th = outElement(outCnt - 1).ci / 2       '１分の距離
 
                 r += th * 0.0 '半径
-                tanC(0).Le = System.Math.Abs(r - Sum / 2)
+                tanC(0).le = System.Math.Abs(r - Sum / 2)
                 tanC(0).x = outElement(outCnt - 1).sx
                 tanC(0).y = outElement(outCnt - 1).sy
 
                 r += th * 1.0
-                tanC(1).Le = System.Math.Abs(r - Sum / 2)
+                tanC(1).le = System.Math.Abs(r - Sum / 2)
                 tanC(1).x = outElement(outCnt - 1).mx
                 tanC(1).y = outElement(outCnt - 1).my
 
                 r += th
-                tanC(2).Le = System.Math.Abs(r - Sum / 2)
+                tanC(2).le = System.Math.Abs(r - Sum / 2)
                 tanC(2).x = outElement(outCnt - 1).ex
                 tanC(2).y = outElement(outCnt - 1).ey
 
@@ -374,29 +374,29 @@ Partial Module mainRead
 
                 r = 0.0
                 r += th * 0.0
-                tanC(5).Le = System.Math.Abs(r - Sum / 2)
+                tanC(5).le = System.Math.Abs(r - Sum / 2)
                 tanC(5).x = outElement(0).ex
                 tanC(5).y = outElement(0).ey
 
                 r += th * 1
-                tanC(4).Le = System.Math.Abs(r - Sum / 2)
+                tanC(4).le = System.Math.Abs(r - Sum / 2)
                 tanC(4).x = outElement(0).mx
                 tanC(4).y = outElement(0).my
 
                 r += th * 1
-                tanC(3).Le = System.Math.Abs(r - Sum / 2)
+                tanC(3).le = System.Math.Abs(r - Sum / 2)
                 tanC(3).x = outElement(0).sx
                 tanC(3).y = outElement(0).sy
 
                 minCi = 6
-                brg = tanC(1).Le
+                brg = tanC(1).le
                 Thrmin = 1
                 For i = 1 To minCi - 2
                     pLen = brg
-                    If pLen > tanC(i).Le Then
+                    If pLen > tanC(i).le Then
 
 
-                        brg = tanC(i).Le
+                        brg = tanC(i).le
                         Thrmin = i
 
                     Else
@@ -407,26 +407,26 @@ Partial Module mainRead
 
                 TCir = TCP.cir_3Point(tanC(0).x, tanC(0).y, tanC(Thrmin).x, tanC(Thrmin).y, tanC(5).x, tanC(5).y)
 
-                outElement(0).Fi = 1                      '種類
-                outElement(0).La = outElement(0).La '属性
-                outElement(0).Va = 0                      '属性２
-                outElement(0).Co = outElement(0).Co      '頂点連結のための
+                outElement(0).fi = 1                      '種類
+                outElement(0).la = outElement(0).la '属性
+                outElement(0).va = 0                      '属性２
+                outElement(0).co = outElement(0).co      '頂点連結のための
 
                 outElement(0).sx = outElement(outCnt - 1).sx                      '開始ｘ座標
                 outElement(0).sy = outElement(outCnt - 1).sy                      '開始ｙ座標
                 outElement(0).ex = outElement(0).ex                           '終点ｘ座標
                 outElement(0).ey = outElement(0).ey                           '終点ｙ座標
 
-                outElement(0).Cx = TCir.Cx                         '中心x座標
-                outElement(0).Cy = TCir.Cy                        '中心y座標
+                outElement(0).cx = TCir.cx                         '中心x座標
+                outElement(0).cy = TCir.cy                        '中心y座標
                 outElement(0).sa = TCir.sa * 180 / pi                        '開始角度
                 outElement(0).ea = TCir.ea * 180 / pi           '終点角度
-                outElement(0).Ra = TCir.Ra                           '半径
-                outElement(0).Bu = TCir.bu                        'バルジ
-                outElement(0).Ci = TCir.Ra * 2 * pi * (TCir.ea - TCir.sa) / (2 * pi)                           '周長
+                outElement(0).ra = TCir.ra                           '半径
+                outElement(0).bu = TCir.bu                        'バルジ
+                outElement(0).ci = TCir.ra * 2 * pi * (TCir.ea - TCir.sa) / (2 * pi)                           '周長
 
                 Dim wrData As pointData
-                wrData = CalX.getmidPoint(TCir.Cx, TCir.Cy, TCir.Ra, TCir.sa, TCir.ea)
+                wrData = CalX.getmidPoint(TCir.cx, TCir.cy, TCir.ra, TCir.sa, TCir.ea)
 
                 outElement(0).mx = wrData.X
                 outElement(0).my = wrData.Y
@@ -460,63 +460,63 @@ Partial Module mainRead
                 ' If the radius reaches convInfo.li, or the element is of kind 1, it is kept as a
                 ' line with its end points only. Centre, angles, radius and bulge are zeroed, and
                 ' length and angle come from those end points.
-                If convInfo.li <= outElement(Nc).Ra Or outElement(Nc).Fi = 1 Then                         '外心を求めた後問題がある('Ra')
+                If convInfo.li <= outElement(Nc).ra Or outElement(Nc).fi = 1 Then                         '外心を求めた後問題がある('ra')
 
-                    dxfElem(ec).Fi = 1                    '種類
-                    dxfElem(ec).La = outElement(Nc).La      '属性
-                    dxfElem(ec).Va = outElement(Nc).La   '属性２名
-                    dxfElem(ec).Co = outElement(Nc).Co      '頂点連結のための
+                    dxfElem(ec).fi = 1                    '種類
+                    dxfElem(ec).la = outElement(Nc).la      '属性
+                    dxfElem(ec).va = outElement(Nc).la   '属性２名
+                    dxfElem(ec).co = outElement(Nc).co      '頂点連結のための
 
                     dxfElem(ec).sx = outElement(Nc).sx          '開始ｘ座標
                     dxfElem(ec).sy = outElement(Nc).sy         '開始ｙ座標
                     dxfElem(ec).ex = outElement(Nc).ex       '終点ｘ座標
                     dxfElem(ec).ey = outElement(Nc).ey     '終点ｙ座標
 
-                    dxfElem(ec).Cx = 0                      '中心x座標
-                    dxfElem(ec).Cy = 0                     '中心y座標
+                    dxfElem(ec).cx = 0                      '中心x座標
+                    dxfElem(ec).cy = 0                     '中心y座標
                     dxfElem(ec).sa = 0                       '開始角度
                     dxfElem(ec).ea = 0          '終点角度
-                    dxfElem(ec).Ra = 0                    '半径
-                    dxfElem(ec).Bu = 0                    'バルジ
+                    dxfElem(ec).ra = 0                    '半径
+                    dxfElem(ec).bu = 0                    'バルジ
 
-                    dxfElem(ec).Le = Ca.LenghtL(dxfElem(ec).sx, dxfElem(ec).sy, dxfElem(ec).ex, dxfElem(ec).ey)          '長さ
+                    dxfElem(ec).le = Ca.LenghtL(dxfElem(ec).sx, dxfElem(ec).sy, dxfElem(ec).ex, dxfElem(ec).ey)          '長さ
                     ' Khantei takes the y difference first, then the x difference.
-                    dxfElem(ec).An = Ca.Khantei(dxfElem(ec).ey - dxfElem(ec).sy, dxfElem(ec).ex - dxfElem(ec).sx)          '角度
+                    dxfElem(ec).an = Ca.Khantei(dxfElem(ec).ey - dxfElem(ec).sy, dxfElem(ec).ex - dxfElem(ec).sx)          '角度
 
                 Else
 
-                    dxfElem(ec).Fi = outElement(Nc).Fi                    '種類
-                    dxfElem(ec).La = outElement(Nc).La      '属性
-                    dxfElem(ec).Va = outElement(Nc).La   '属性２名
-                    dxfElem(ec).Co = outElement(Nc).Co      '頂点連結のための
+                    dxfElem(ec).fi = outElement(Nc).fi                    '種類
+                    dxfElem(ec).la = outElement(Nc).la      '属性
+                    dxfElem(ec).va = outElement(Nc).la   '属性２名
+                    dxfElem(ec).co = outElement(Nc).co      '頂点連結のための
 
                     dxfElem(ec).sx = outElement(Nc).sx          '開始ｘ座標
                     dxfElem(ec).sy = outElement(Nc).sy         '開始ｙ座標
                     dxfElem(ec).ex = outElement(Nc).ex       '終点ｘ座標
                     dxfElem(ec).ey = outElement(Nc).ey     '終点ｙ座標
 
-                    dxfElem(ec).Cx = outElement(Nc).Cx                      '中心x座標
-                    dxfElem(ec).Cy = outElement(Nc).Cy                      '中心y座標
+                    dxfElem(ec).cx = outElement(Nc).cx                      '中心x座標
+                    dxfElem(ec).cy = outElement(Nc).cy                      '中心y座標
                     dxfElem(ec).sa = outElement(Nc).sa                        '開始角度
                     dxfElem(ec).ea = outElement(Nc).ea         '終点角度
-                    dxfElem(ec).Ra = outElement(Nc).Ra                    '半径
-                    dxfElem(ec).Bu = outElement(Nc).Bu              'バルジ
+                    dxfElem(ec).ra = outElement(Nc).ra                    '半径
+                    dxfElem(ec).bu = outElement(Nc).bu              'バルジ
 
-                    dxfElem(ec).Ci = outElement(Nc).Ra * 2 * pi * (outElement(Nc).ea - outElement(Nc).sa) / (2 * pi)    '周長
+                    dxfElem(ec).ci = outElement(Nc).ra * 2 * pi * (outElement(Nc).ea - outElement(Nc).sa) / (2 * pi)    '周長
 
-                    midpoint = Ca.getmidPoint(outElement(Nc).Cx, outElement(Nc).Cy, outElement(Nc).Ra, outElement(Nc).sa, outElement(Nc).ea)
+                    midpoint = Ca.getmidPoint(outElement(Nc).cx, outElement(Nc).cy, outElement(Nc).ra, outElement(Nc).sa, outElement(Nc).ea)
 
                     dxfElem(ec).mx = midpoint.X
                     dxfElem(ec).my = midpoint.Y
 
-                    dxfElem(ec).Ci = dxfElem(ec).Ra * pi * 2 * (dxfElem(ec).ea - dxfElem(ec).sa) / (2 * pi)
+                    dxfElem(ec).ci = dxfElem(ec).ra * pi * 2 * (dxfElem(ec).ea - dxfElem(ec).sa) / (2 * pi)
 
 
                 End If
 
                 ' Kind 1 boxes the end points. Kind 2 boxes the arc, then keeps the full circle's
                 ' box in rx, ry, rw and rh. Kind 3 boxes the circle.
-                Select Case dxfElem(ec).Fi
+                Select Case dxfElem(ec).fi
                     Case 1
                         rc = Ca.rectangSearchL(dxfElem(ec).sx, dxfElem(ec).sy, dxfElem(ec).ex, dxfElem(ec).ey)
 
@@ -527,7 +527,7 @@ Partial Module mainRead
                         dxfElem(ec).ty = rc.ty
 
                     Case 2
-                        rc = Ca.rectangSearchA(dxfElem(ec).Cx, dxfElem(ec).Cy, dxfElem(ec).Ra, dxfElem(ec).sa, dxfElem(ec).ea)
+                        rc = Ca.rectangSearchA(dxfElem(ec).cx, dxfElem(ec).cy, dxfElem(ec).ra, dxfElem(ec).sa, dxfElem(ec).ea)
 
                         dxfElem(ec).bx = rc.bx
                         dxfElem(ec).by = rc.by
@@ -535,18 +535,18 @@ Partial Module mainRead
                         dxfElem(ec).tx = rc.tx
                         dxfElem(ec).ty = rc.ty
 
-                        rc = Ca.rectangSearchC(dxfElem(ec).Cx, dxfElem(ec).Cy, dxfElem(ec).Ra)
+                        rc = Ca.rectangSearchC(dxfElem(ec).cx, dxfElem(ec).cy, dxfElem(ec).ra)
 
                         ' rx and ry are the left x and top y of the circle's box. rw and rh are
-                        ' the diameter, so Ra = 3 gives 6.
+                        ' the diameter, so ra = 3 gives 6.
                         dxfElem(ec).rx = rc.bx
                         dxfElem(ec).ry = rc.ty
-                        dxfElem(ec).rw = dxfElem(ec).Ra * 2
-                        dxfElem(ec).rh = dxfElem(ec).Ra * 2
+                        dxfElem(ec).rw = dxfElem(ec).ra * 2
+                        dxfElem(ec).rh = dxfElem(ec).ra * 2
 
                     Case 3
 
-                        rc = Ca.rectangSearchC(dxfElem(ec).Cx, dxfElem(ec).Cy, dxfElem(ec).Ra)
+                        rc = Ca.rectangSearchC(dxfElem(ec).cx, dxfElem(ec).cy, dxfElem(ec).ra)
 
                         dxfElem(ec).bx = rc.bx
                         dxfElem(ec).by = rc.by
@@ -556,8 +556,8 @@ Partial Module mainRead
 
                         dxfElem(ec).rx = rc.bx
                         dxfElem(ec).ry = rc.ty
-                        dxfElem(ec).rw = dxfElem(ec).Ra * 2
-                        dxfElem(ec).rh = dxfElem(ec).Ra * 2
+                        dxfElem(ec).rw = dxfElem(ec).ra * 2
+                        dxfElem(ec).rh = dxfElem(ec).ra * 2
                 End Select
 
                 ec = ec + 1
@@ -587,60 +587,60 @@ Partial Module mainRead
 
             For Nc = 0 To cnt - 1
 
-                If convInfo.li <= transElement(Nc).Ra Or transElement(Nc).Fi = 1 Then                         '外心を求めた後問題がある('Ra')
+                If convInfo.li <= transElement(Nc).ra Or transElement(Nc).fi = 1 Then                         '外心を求めた後問題がある('ra')
 
-                    dxfElem(ec).Fi = 1                    '種類
-                    dxfElem(ec).La = transElement(Nc).La      '属性
-                    dxfElem(ec).Va = transElement(Nc).La   '属性２名
-                    dxfElem(ec).Co = transElement(Nc).Co      '頂点連結のための
+                    dxfElem(ec).fi = 1                    '種類
+                    dxfElem(ec).la = transElement(Nc).la      '属性
+                    dxfElem(ec).va = transElement(Nc).la   '属性２名
+                    dxfElem(ec).co = transElement(Nc).co      '頂点連結のための
 
                     dxfElem(ec).sx = transElement(Nc).sx          '開始ｘ座標
                     dxfElem(ec).sy = transElement(Nc).sy         '開始ｙ座標
                     dxfElem(ec).ex = transElement(Nc).ex       '終点ｘ座標
                     dxfElem(ec).ey = transElement(Nc).ey     '終点ｙ座標
 
-                    dxfElem(ec).Cx = 0                      '中心x座標
-                    dxfElem(ec).Cy = 0                     '中心y座標
+                    dxfElem(ec).cx = 0                      '中心x座標
+                    dxfElem(ec).cy = 0                     '中心y座標
                     dxfElem(ec).sa = 0                       '開始角度
                     dxfElem(ec).ea = 0          '終点角度
-                    dxfElem(ec).Ra = 0                    '半径
-                    dxfElem(ec).Bu = 0                    'バルジ
+                    dxfElem(ec).ra = 0                    '半径
+                    dxfElem(ec).bu = 0                    'バルジ
 
-                    dxfElem(ec).Le = Ca.LenghtL(dxfElem(ec).sx, dxfElem(ec).sy, dxfElem(ec).ex, dxfElem(ec).ey)          '長さ
-                    dxfElem(ec).An = Ca.Khantei(dxfElem(ec).ey - dxfElem(ec).sy, dxfElem(ec).ex - dxfElem(ec).sx)          '角度
+                    dxfElem(ec).le = Ca.LenghtL(dxfElem(ec).sx, dxfElem(ec).sy, dxfElem(ec).ex, dxfElem(ec).ey)          '長さ
+                    dxfElem(ec).an = Ca.Khantei(dxfElem(ec).ey - dxfElem(ec).sy, dxfElem(ec).ex - dxfElem(ec).sx)          '角度
 
                 Else
 
-                    dxfElem(ec).Fi = transElement(Nc).Fi                    '種類
-                    dxfElem(ec).La = transElement(Nc).La      '属性
-                    dxfElem(ec).Va = transElement(Nc).La   '属性２名
-                    dxfElem(ec).Co = transElement(Nc).Co      '頂点連結のための
+                    dxfElem(ec).fi = transElement(Nc).fi                    '種類
+                    dxfElem(ec).la = transElement(Nc).la      '属性
+                    dxfElem(ec).va = transElement(Nc).la   '属性２名
+                    dxfElem(ec).co = transElement(Nc).co      '頂点連結のための
 
                     dxfElem(ec).sx = transElement(Nc).sx          '開始ｘ座標
                     dxfElem(ec).sy = transElement(Nc).sy         '開始ｙ座標
                     dxfElem(ec).ex = transElement(Nc).ex       '終点ｘ座標
                     dxfElem(ec).ey = transElement(Nc).ey     '終点ｙ座標
 
-                    dxfElem(ec).Cx = transElement(Nc).Cx                      '中心x座標
-                    dxfElem(ec).Cy = transElement(Nc).Cy                      '中心y座標
+                    dxfElem(ec).cx = transElement(Nc).cx                      '中心x座標
+                    dxfElem(ec).cy = transElement(Nc).cy                      '中心y座標
                     dxfElem(ec).sa = transElement(Nc).sa                        '開始角度
                     dxfElem(ec).ea = transElement(Nc).ea         '終点角度
-                    dxfElem(ec).Ra = transElement(Nc).Ra                    '半径
-                    dxfElem(ec).Bu = transElement(Nc).Bu              'バルジ
+                    dxfElem(ec).ra = transElement(Nc).ra                    '半径
+                    dxfElem(ec).bu = transElement(Nc).bu              'バルジ
 
-                    dxfElem(ec).Ci = transElement(Nc).Ra * 2 * pi * (transElement(Nc).ea - transElement(Nc).sa) / (2 * pi)    '周長
+                    dxfElem(ec).ci = transElement(Nc).ra * 2 * pi * (transElement(Nc).ea - transElement(Nc).sa) / (2 * pi)    '周長
 
-                    midpoint = Ca.getmidPoint(transElement(Nc).Cx, transElement(Nc).Cy, transElement(Nc).Ra, transElement(Nc).sa, transElement(Nc).ea)
+                    midpoint = Ca.getmidPoint(transElement(Nc).cx, transElement(Nc).cy, transElement(Nc).ra, transElement(Nc).sa, transElement(Nc).ea)
 
                     dxfElem(ec).mx = midpoint.X
                     dxfElem(ec).my = midpoint.Y
 
-                    dxfElem(ec).Ci = dxfElem(ec).Ra * pi * 2 * (dxfElem(ec).ea - dxfElem(ec).sa) / (2 * pi)
+                    dxfElem(ec).ci = dxfElem(ec).ra * pi * 2 * (dxfElem(ec).ea - dxfElem(ec).sa) / (2 * pi)
 
 
                 End If
 
-                Select Case dxfElem(ec).Fi
+                Select Case dxfElem(ec).fi
                     Case 1
                         rc = Ca.rectangSearchL(dxfElem(ec).sx, dxfElem(ec).sy, dxfElem(ec).ex, dxfElem(ec).ey)
 
@@ -651,7 +651,7 @@ Partial Module mainRead
                         dxfElem(ec).ty = rc.ty
 
                     Case 2
-                        rc = Ca.rectangSearchA(dxfElem(ec).Cx, dxfElem(ec).Cy, dxfElem(ec).Ra, dxfElem(ec).sa, dxfElem(ec).ea)
+                        rc = Ca.rectangSearchA(dxfElem(ec).cx, dxfElem(ec).cy, dxfElem(ec).ra, dxfElem(ec).sa, dxfElem(ec).ea)
 
                         dxfElem(ec).bx = rc.bx
                         dxfElem(ec).by = rc.by
@@ -659,16 +659,16 @@ Partial Module mainRead
                         dxfElem(ec).tx = rc.tx
                         dxfElem(ec).ty = rc.ty
 
-                        rc = Ca.rectangSearchC(dxfElem(ec).Cx, dxfElem(ec).Cy, dxfElem(ec).Ra)
+                        rc = Ca.rectangSearchC(dxfElem(ec).cx, dxfElem(ec).cy, dxfElem(ec).ra)
 
                         dxfElem(ec).rx = rc.bx
                         dxfElem(ec).ry = rc.ty
-                        dxfElem(ec).rw = dxfElem(ec).Ra * 2
-                        dxfElem(ec).rh = dxfElem(ec).Ra * 2
+                        dxfElem(ec).rw = dxfElem(ec).ra * 2
+                        dxfElem(ec).rh = dxfElem(ec).ra * 2
 
                     Case 3
 
-                        rc = Ca.rectangSearchC(dxfElem(ec).Cx, dxfElem(ec).Cy, dxfElem(ec).Ra)
+                        rc = Ca.rectangSearchC(dxfElem(ec).cx, dxfElem(ec).cy, dxfElem(ec).ra)
 
                         dxfElem(ec).bx = rc.bx
                         dxfElem(ec).by = rc.by
@@ -678,8 +678,8 @@ Partial Module mainRead
 
                         dxfElem(ec).rx = rc.bx
                         dxfElem(ec).ry = rc.ty
-                        dxfElem(ec).rw = dxfElem(ec).Ra * 2
-                        dxfElem(ec).rh = dxfElem(ec).Ra * 2
+                        dxfElem(ec).rw = dxfElem(ec).ra * 2
+                        dxfElem(ec).rh = dxfElem(ec).ra * 2
                 End Select
 
                 ec = ec + 1
