@@ -152,8 +152,8 @@ Public Class clsFtp
                                       ByVal userName As String, _
                                       ByVal passWord As String)
 
-        Dim lines() As String = Nothing
-        Dim csvresult As String = ""
+        Dim upFiles() As String = Nothing
+        Dim upFolder As String = ""
         Dim ftp As Net.WebClient = Nothing
 
         Dim TargetRootPath As String = tergetFolder
@@ -173,20 +173,20 @@ Public Class clsFtp
         Try
             For Each dir As String In targetDirs
                 'アップ先のFTPフォルダを作成
-                csvresult = saveFile + dir.Replace(TargetRootPath, "").Replace("\", "/")
+                upFolder = saveFile + dir.Replace(TargetRootPath, "").Replace("\", "/")
 
                 ' Errors are swallowed, so an already existing server directory does not stop the run.
-                MkDir(csvresult, userName, passWord)
+                MkDir(upFolder, userName, passWord)
 
                 '存在する全ファイルを取得
-                lines = System.IO.Directory.GetFiles(dir _
+                upFiles = System.IO.Directory.GetFiles(dir _
                                                      , "*" _
                              , System.IO.SearchOption.TopDirectoryOnly)
                 'ファイル
 
-                For Each line As String In lines
+                For Each upFile As String In upFiles
                     'アップロード
-                    ftp.UploadFile(csvresult + "/" + System.IO.Path.GetFileName(line), line)
+                    ftp.UploadFile(upFolder + "/" + System.IO.Path.GetFileName(upFile), upFile)
                 Next
             Next
         Finally
@@ -292,10 +292,8 @@ Public Class clsFtp
                 End If
             Next
 
-            Dim result() As String
             ' An empty listing leaves tmpresult Nothing, and gives an empty list.
             If tmpresult Is Nothing Then ReDim tmpresult(-1)
-            ReDim result((tmpresult.Length) - 1)
             For tmpVoid = 0 To (tmpresult.Length - 1)
                 ' Removes the LF left at the start of each entry by the CR split.
                 tmpStr2 = tmpresult(tmpVoid).Replace(vbCrLf, "")
@@ -304,14 +302,12 @@ Public Class clsFtp
                 tmpresult(tmpVoid) = tmpStr2
             Next
 
-            result = tmpresult
-
 
             Console.WriteLine(res)
 
             Console.WriteLine("{0}: {1}", ftpres.StatusCode, ftpres.StatusDescription)
 
-            Return result
+            Return tmpresult
         Finally
             ftpstr.Close()
             ftpres.Close()

@@ -427,7 +427,7 @@ Partial Module mainRead
         Public Function rectangSearchA(ByVal centPointX As Double, ByVal cetPointY As Double, _
                                        ByVal radVal As Double, ByVal stAng As Double, _
                                        ByVal enAng As String) As rectPoint
-            Dim poky As Double, poix As Double, pokx As Double, poiy As Double, i As Short, k As Short, n As Short
+            Dim maxX As Double, minY As Double, minX As Double, maxY As Double, i As Short, k As Short, n As Short
             '線端点を一時転送
             Dim xElem(6) As poleExp
             '初期処理
@@ -467,68 +467,66 @@ Partial Module mainRead
 
             '一番大きいｘ座標点を求める。
             k = 0
-            ' poky ends as the largest x, poiy the largest y, pokx the smallest x and poix the
-            ' smallest y.
             For k = 0 To 5
                 If xElem(k).ex = True Then
-                    poky = xElem(k).x
+                    maxX = xElem(k).x
                     Exit For
                 End If
             Next k
             For n = k To 5
-                If xElem(n).ex = True And poky < xElem(n).x Then
-                    poky = xElem(n).x
+                If xElem(n).ex = True And maxX < xElem(n).x Then
+                    maxX = xElem(n).x
                 Else
-                    poky = poky
+                    maxX = maxX
                 End If
             Next n
             k = 0
             For k = 0 To 5
                 If xElem(k).ex = True Then
-                    poiy = xElem(k).y
+                    maxY = xElem(k).y
                     Exit For
                 End If
             Next k
 
             For n = k To 5
-                If xElem(n).ex = True And poiy < xElem(n).y Then
-                    poiy = xElem(n).y
+                If xElem(n).ex = True And maxY < xElem(n).y Then
+                    maxY = xElem(n).y
                 Else
-                    poiy = poiy
+                    maxY = maxY
                 End If
             Next n
             k = 0
             For k = 0 To 5
                 If xElem(k).ex = True Then
-                    pokx = xElem(k).x
+                    minX = xElem(k).x
                     Exit For
                 End If
             Next k
             For n = k To 5
-                If xElem(n).ex = True And pokx > xElem(n).x Then
-                    pokx = xElem(n).x
+                If xElem(n).ex = True And minX > xElem(n).x Then
+                    minX = xElem(n).x
                 Else
-                    pokx = pokx
+                    minX = minX
                 End If
             Next n
             k = 0
             For k = 0 To 5
                 If xElem(k).ex = True Then
-                    poix = xElem(k).y
+                    minY = xElem(k).y
                     Exit For
                 End If
             Next k
             For n = k To 5
-                If xElem(n).ex = True And poix > xElem(n).y Then
-                    poix = xElem(n).y
+                If xElem(n).ex = True And minY > xElem(n).y Then
+                    minY = xElem(n).y
                 Else
-                    poix = poix
+                    minY = minY
                 End If
             Next n
-            rectangSearchA.bx = pokx
-            rectangSearchA.by = poix
-            rectangSearchA.tx = poky
-            rectangSearchA.ty = poiy
+            rectangSearchA.bx = minX
+            rectangSearchA.by = minY
+            rectangSearchA.tx = maxX
+            rectangSearchA.ty = maxY
             If ec Mod 100 = 0 Then ReDim Preserve dxfElem(ec + 100)
         End Function
         Public Function getmidPoint(ByVal cx As Double, ByVal cy As Double, _

@@ -75,7 +75,7 @@ Partial Module mainRead
         ''' Rounds the value to 8 decimals and returns fixed-point text with 8 decimal places. For
         ''' example, 2.5 gives "2.50000000" and 3 gives "3.00000000".
         ''' </summary>
-        Private Function makeUniform(ByVal indStr As Double) As String
+        Private Function makeUniform(ByVal indVal As Double) As String
 
             Dim EPos As Integer
             Dim lRet As Integer
@@ -89,7 +89,7 @@ Partial Module mainRead
             ' Int(x * 10^8 + 0.5) / 10^8 rounds half up at the eighth decimal. Str always uses "."
             ' and puts a leading space before non-negative values, hence the Trim. Very small or
             ' large values come out in E notation.
-            outStr = Trim(Str((Int(indStr * 10 ^ 8 + 0.5)) / (10 ^ 8)))
+            outStr = Trim(Str((Int(indVal * 10 ^ 8 + 0.5)) / (10 ^ 8)))
             ' Rewrites E notation as plain digits. For example, "1E-05" becomes "0.00001", and the
             ' padding below turns that into "0.00001000".
             If InStr(outStr, "E") > 0 Then

@@ -68,22 +68,22 @@ Partial Module mainRead
 
                                 End If
 
-                                Dim rock As Double
+                                Dim avrR As Double
                                 ' This is the mean radius of the run scaled by convInfo.mo. Radii
                                 ' 10, 10.4 and 9.8 give Sum = 30.2 and Ci = 3, so with convInfo.mo
                                 ' = 1.0 the value is about 10.067.
-                                rock = Sum / Ci * convInfo.mo
+                                avrR = Sum / Ci * convInfo.mo
 
                                 If transElement(i).bu > 0.0 Then
 
-                                    Gousei(i, j + 1, rock)
+                                    Gousei(i, j + 1, avrR)
 
                                     nS = j
                                     Ci = 0
 
                                 Else
 
-                                    Gousei(i, j + 1, rock)
+                                    Gousei(i, j + 1, avrR)
 
                                     nS = j
                                     Ci = 0
@@ -108,12 +108,12 @@ Partial Module mainRead
 
                             End If
 
-                            Dim rock As Double
-                            rock = Sum / Ci * convInfo.mo
+                            Dim avrR As Double
+                            avrR = Sum / Ci * convInfo.mo
 
                             If transElement(i).bu > 0.0 Then
 
-                                Gousei(i, j, rock)
+                                Gousei(i, j, avrR)
 
                                 ' nS moves to j, the element that broke the run, so that element
                                 ' starts the next pass.
@@ -123,7 +123,7 @@ Partial Module mainRead
                                 Ci = 0
 
                             Else
-                                Gousei(i, j, rock)
+                                Gousei(i, j, avrR)
 
                                 nS = j
                                 Ci = 0

@@ -463,7 +463,7 @@ Partial Module mainRead
             Dim rangeRate As Single = 0.2
             Dim FT As Single = 0.2
             Dim cot As Single = 1
-            Dim leg As Double
+            Dim avrR As Double
 
             cnt3 = 0 'frist変数
             Do Until cnt3 > cnt - 1
@@ -494,14 +494,14 @@ Partial Module mainRead
                             ' and nothing is left to scan.
                             If SecondST = cnt - 1 Then
                                 If kazu = 0 Then Mama(cnt3) : cnt3 = SecondST : Exit For
-                                ' With cot at 1, leg is the mean radius of the run. kazu starts at
+                                ' With cot at 1, avrR is the mean radius of the run. kazu starts at
                                 ' 0 on each call and returns to 0 after every merge.
-                                leg = newRadius / kazu * cot
+                                avrR = newRadius / kazu * cot
                                 If transElement(First).bu > 0 Then
-                                    Gousei(First, SecondST + 1, leg)
+                                    Gousei(First, SecondST + 1, avrR)
                                     cnt3 = SecondST : kazu = 0
                                 Else
-                                    Gousei(First, SecondST + 1, leg)
+                                    Gousei(First, SecondST + 1, avrR)
                                     cnt3 = SecondST : kazu = 0
                                 End If
                                 Exit Sub
@@ -510,12 +510,12 @@ Partial Module mainRead
                             If kazu = 0 Then
                                 Mama(cnt3) : cnt3 = SecondST : Exit For
                             End If
-                            leg = newRadius / kazu * cot
+                            avrR = newRadius / kazu * cot
                             If transElement(First).bu > 0 Then
-                                Gousei(First, SecondST, leg)
+                                Gousei(First, SecondST, avrR)
                                 cnt3 = SecondST : kazu = 0
                             Else
-                                Gousei(First, SecondST, leg)
+                                Gousei(First, SecondST, avrR)
                                 cnt3 = SecondST : kazu = 0
                             End If
                             Exit For

@@ -144,27 +144,27 @@ Partial Module mainRead
                 ' Each kind writes one line of "size-color<TAB>count" groups separated by commas.
                 ' The last group is written after the loop, with no trailing comma.
                 For arr = 0 To pointDia.Length - 2    '要素上部
-                    readDxf_new.co = readDxf_new.co & pointDia(arr).el & "-" & pointDia(arr).cn & vbTab & CInt(pointDia(arr).ts) & ","
+                    readDxf_new.co = readDxf_new.co & pointDia(arr).el & "-" & pointDia(arr).cn & vbTab & pointDia(arr).ts & ","
                 Next
-                readDxf_new.co = readDxf_new.co & pointDia(pointDia.Length - 1).el & "-" & pointDia(pointDia.Length - 1).cn & vbTab & CInt(pointDia(pointDia.Length - 1).ts)
+                readDxf_new.co = readDxf_new.co & pointDia(pointDia.Length - 1).el & "-" & pointDia(pointDia.Length - 1).cn & vbTab & pointDia(pointDia.Length - 1).ts
                 readDxf_new.co = readDxf_new.co + vbCrLf
             Else
                 readDxf_new.co = readDxf_new.co + "noelmP" + vbCrLf
             End If
             If lineLeng IsNot Nothing Then
                 For arr = 0 To lineLeng.Length - 2    '要素上部
-                    readDxf_new.co = readDxf_new.co & lineLeng(arr).el & "-" & lineLeng(arr).cn & vbTab & CInt(lineLeng(arr).ts) & ","
+                    readDxf_new.co = readDxf_new.co & lineLeng(arr).el & "-" & lineLeng(arr).cn & vbTab & lineLeng(arr).ts & ","
                 Next
-                readDxf_new.co = readDxf_new.co & lineLeng(lineLeng.Length - 1).el & "-" & lineLeng(lineLeng.Length - 1).cn & vbTab & CInt(lineLeng(lineLeng.Length - 1).ts)
+                readDxf_new.co = readDxf_new.co & lineLeng(lineLeng.Length - 1).el & "-" & lineLeng(lineLeng.Length - 1).cn & vbTab & lineLeng(lineLeng.Length - 1).ts
                 readDxf_new.co = readDxf_new.co + vbCrLf
             Else
                 readDxf_new.co = readDxf_new.co + "noelmL" + vbCrLf
             End If
             If arcRad IsNot Nothing Then
                 For arr = 0 To arcRad.Length - 2    '要素上部
-                    readDxf_new.co = readDxf_new.co & arcRad(arr).el & "-" & arcRad(arr).cn & vbTab & CInt(arcRad(arr).ts) & ","
+                    readDxf_new.co = readDxf_new.co & arcRad(arr).el & "-" & arcRad(arr).cn & vbTab & arcRad(arr).ts & ","
                 Next
-                readDxf_new.co = readDxf_new.co & arcRad(arcRad.Length - 1).el & "-" & arcRad(arcRad.Length - 1).cn & vbTab & CInt(arcRad(arcRad.Length - 1).ts)
+                readDxf_new.co = readDxf_new.co & arcRad(arcRad.Length - 1).el & "-" & arcRad(arcRad.Length - 1).cn & vbTab & arcRad(arcRad.Length - 1).ts
                 readDxf_new.co = readDxf_new.co + vbCrLf
             Else
                 readDxf_new.co = readDxf_new.co + "noelmA" + vbCrLf
@@ -172,9 +172,9 @@ Partial Module mainRead
 
             If circDia IsNot Nothing Then
                 For arr = 0 To circDia.Length - 2    '要素上部
-                    readDxf_new.co = readDxf_new.co & circDia(arr).el & "-" & circDia(arr).cn & vbTab & CInt(circDia(arr).ts) & ","
+                    readDxf_new.co = readDxf_new.co & circDia(arr).el & "-" & circDia(arr).cn & vbTab & circDia(arr).ts & ","
                 Next
-                readDxf_new.co = readDxf_new.co & circDia(circDia.Length - 1).el & "-" & circDia(circDia.Length - 1).cn & vbTab & CInt(circDia(circDia.Length - 1).ts)
+                readDxf_new.co = readDxf_new.co & circDia(circDia.Length - 1).el & "-" & circDia(circDia.Length - 1).cn & vbTab & circDia(circDia.Length - 1).ts
                 readDxf_new.co = readDxf_new.co + vbCrLf
             Else
                 readDxf_new.co = readDxf_new.co + "noelmC" + vbCrLf
