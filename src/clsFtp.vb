@@ -302,7 +302,6 @@ Public Class clsFtp
                 tmpresult(tmpVoid) = tmpStr2
             Next
 
-
             Console.WriteLine(res)
 
             Console.WriteLine("{0}: {1}", ftpres.StatusCode, ftpres.StatusDescription)
